@@ -220,12 +220,18 @@ Partial Public Class Migrador
             End If
             myCommand.CommandType = type
             myCommand.CommandText = sp
+            For Each par In Parametros
+                Dim tipo As DbParameter = myProvider.CreateParameter
+                tipo.Value = par.Value
+                LoadParameter(par.Key, ParameterDirection.Input, tipo.DbType, par.Value)
+            Next
             Dim err As String
             Dim cant = myCommand.ExecuteNonQuery()
             err = ""
         Catch ex As Exception
             Throw ex
         Finally
+            Parametros.Clear()
         End Try
     End Sub
 
@@ -358,5 +364,131 @@ Partial Public Class Migrador
         End If
     End Sub
 
+    Public Sub MigrarRubros()
+        CreateConnection()
+        myConnection.Open()
+        myTransaction = myConnection.BeginTransaction
+        myCommand = myProvider.CreateCommand
+        myCommand.Connection = myConnection
+        myCommand.Transaction = myTransaction
+        myCommand.CommandType = CommandType.Text
+
+        Dim count As Integer = 0
+        Dim counter As Integer = 0
+        Dim r As DialogResult
+
+        Dim _key As Integer = 0
+        Dim _rubro As Integer = 0
+        Dim _sql As String = ""
+        Dim _desc As String = ""
+
+        pgb.Maximum = Me.DSMigrador.Tables("Rubros").Rows.Count
+        pgb.Minimum = 0
+        pgb.Value = 0
+
+        For Each rows As DataRow In Me.DSMigrador.Tables("Rubros").Rows
+            Application.DoEvents()
+            Try
+                counter += 1
+                pgb.Value = counter
+                'Se saltean los rubros sin número
+                If String.IsNullOrEmpty(rows("NUMERO").ToString.Trim) Then
+                    Continue For
+                End If
+
+                'NUMERO es rubro.subrubro (12.05): el subrubro es NUMERO * 100 y el rubro su parte entera
+                _key = Convert.ToInt32(CDec(rows("NUMERO")) * 100)
+                _rubro = _key \ 100
+
+                If IsNumeric(Microsoft.VisualBasic.Left(rows("DESCRIP").Trim.Replace("'", "´"), 3)) Then
+                    _desc = Microsoft.VisualBasic.Left(rows("DESCRIP").Trim.Replace("'", "´").ToString.Substring(3).Trim, 60)
+                Else
+                    _desc = Microsoft.VisualBasic.Left(rows("DESCRIP").Trim.Replace("'", "´"), 60).Trim
+                End If
+
+                'Un NUMERO entero (12.00) es también el rubro
+                If _key Mod 100 = 0 Then
+                    If ConsultaSQL("SELECT * FROM Rubros WHERE IdRubro = @IdRubro", "@IdRubro", _rubro).Rows.Count = 0 Then
+                        _sql = Rubros_I(_rubro, _desc)
+                    Else
+                        _sql = Rubros_U(_rubro, _desc)
+                    End If
+                    Execute(_sql, CommandType.Text)
+                End If
+
+                If GetIdSubRubro(_key) Is Nothing Then
+                    _sql = SubRubros_I(_key, _rubro, _desc)
+                Else
+                    _sql = SubRubros_U(_key, _rubro, _desc)
+                End If
+                Execute(_sql, CommandType.Text)
+            Catch ex As Exception
+                Dim objWriter As IO.StreamWriter
+                objWriter = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
+                objWriter.WriteLine(_sql)
+                objWriter.WriteLine(ex.Message)
+                objWriter.Close()
+                If Not ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
+                    r = MessageBox.Show(ex.Message & vbCr &
+                                       "---------------------------------" & vbCr &
+                                       _sql & " sigue?", Me.Text,
+                    MessageBoxButtons.YesNo)
+                    If r = DialogResult.No Then
+                        Exit For
+                    End If
+                    count = count + 1
+                End If
+
+            End Try
+        Next
+
+        r = DialogResult.Yes
+        If count > 0 Then
+            r = MessageBox.Show("No se migraron " & count.ToString & " Rubros. Confirma la actualizacion ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        End If
+        If r = DialogResult.Yes Then
+            myTransaction.Commit()
+            MessageBox.Show(CStr(counter - count) & " Rubros fueron migrados con exito!!!!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            pgb.Value = 0
+        Else
+            Throw New Exception("No se grabaron los registros")
+        End If
+    End Sub
+
+    'Consulta de SIGA con un parámetro, sobre la conexión abierta y dentro de la transacción en curso.
+    Private Function ConsultaSQL(ByVal sql As String, ByVal parametro As String, ByVal valor As Object) As DataTable
+        Dim cmdNet As New SqlClient.SqlCommand(sql, myConnection, myTransaction)
+        Dim dt As New DataTable
+        cmdNet.Parameters.AddWithValue(parametro, valor)
+        Using reader As SqlClient.SqlDataReader = cmdNet.ExecuteReader
+            dt.Load(reader)
+        End Using
+        Return dt
+    End Function
+
+    Public Function GetMarca(ByVal grupo As String) As DataRow
+        Dim dt As DataTable = ConsultaSQL("SELECT * FROM Marcas WHERE IdMarca = @IdMarca", "@IdMarca", grupo)
+        If dt.Rows.Count = 0 Then Return Nothing
+        Return dt.Rows(0)
+    End Function
+
+    Public Function GetIdSubRubro(ByVal idSubRubro As Integer) As DataRow
+        Dim dt As DataTable = ConsultaSQL("SELECT IdRubro, IdSubRubro FROM SubRubros WHERE IdSubRubro = @IdSubRubro", "@IdSubRubro", idSubRubro)
+        If dt.Rows.Count = 0 Then Return Nothing
+        Return dt.Rows(0)
+    End Function
+
+    Public Function GetIdProveedor(ByVal idProveedorNativo As String) As Long
+        Dim dt As DataTable = ConsultaSQL("SELECT IdProveedor FROM Proveedores WHERE IdProveedorNativo = @IdProveedorNativo", "@IdProveedorNativo", idProveedorNativo)
+        If dt.Rows.Count = 0 Then Return 0
+        Return CLng(dt.Rows(0)("IdProveedor"))
+    End Function
+
+    Public Function GetUltimoIdProveedor() As Long
+        Dim cmdNet As New SqlClient.SqlCommand("SELECT MAX(IdProveedor) FROM Proveedores", myConnection, myTransaction)
+        Dim ultimo As Object = cmdNet.ExecuteScalar
+        If IsDBNull(ultimo) Then Return 0
+        Return CLng(ultimo)
+    End Function
 
 End Class

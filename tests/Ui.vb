@@ -1,0 +1,55 @@
+''' <summary>
+''' Lo que comparten las pruebas: responde los cuadros modales (MessageBox, InputBox, FolderBrowserDialog)
+''' que abre el programa, con un Timer que sigue corriendo mientras el cuadro está abierto.
+''' </summary>
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+Module Ui
+
+    ''' <summary>Textos de los cuadros que se respondieron, en orden.</summary>
+    Public Mensajes As New List(Of String)
+
+    ''' <summary>
+    ''' Corre accion respondiendo cada cuadro modal que se abra con la siguiente respuesta de la cola;
+    ''' un String se escribe en el TextBox del cuadro (InputBox) y lo acepta, un DialogResult lo cierra así.
+    ''' </summary>
+    Public Sub Responder(ByVal accion As Action, ByVal ParamArray respuestas() As Object)
+        Dim cola As New Queue(Of Object)(respuestas)
+        Dim timer As New Timer With {.Interval = 100}
+        Mensajes.Clear()
+        AddHandler timer.Tick,
+            Sub()
+                For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
+                    If Not f.Modal OrElse f.DialogResult <> DialogResult.None Then Continue For
+                    Dim texto = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                    Mensajes.Add(If(texto IsNot Nothing, CStr(texto.GetValue(f)), f.Text))
+                    Dim respuesta = If(cola.Count > 0, cola.Dequeue, DialogResult.Cancel)
+                    If TypeOf respuesta Is String Then
+                        Controles(f).OfType(Of TextBox).First.Text = CStr(respuesta)
+                        respuesta = DialogResult.OK
+                    End If
+                    f.DialogResult = CType(respuesta, DialogResult)
+                Next
+            End Sub
+        timer.Start()
+        Try
+            accion()
+        Finally
+            timer.Stop()
+            timer.Dispose()
+        End Try
+    End Sub
+
+    Private Function Controles(ByVal c As Control) As IEnumerable(Of Control)
+        Return c.Controls.Cast(Of Control).SelectMany(Function(h) {h}.Concat(Controles(h)))
+    End Function
+
+    ''' <summary>Carpeta nueva y vacía que pasa a ser la carpeta actual, donde el programa busca Settings.txt.</summary>
+    Public Function CarpetaNueva() As String
+        Dim carpeta = Path.Combine(Path.GetTempPath, "migrador-" & Guid.NewGuid.ToString("N"))
+        Directory.CreateDirectory(carpeta)
+        Environment.CurrentDirectory = carpeta
+        Return carpeta
+    End Function
+
+End Module
