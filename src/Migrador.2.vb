@@ -180,14 +180,14 @@ Partial Public Class Migrador
             dgvTransportes.DataSource = Me.DSMigrador.Tables("Transportes")
 
 
-            tssRegistrosMarcas.Text = (dgvMarcas.RowCount - 1).ToString & " Registros"
-            tssRegistrosRubros.Text = (dgvRubros.RowCount - 1).ToString & " Registros"
-            tssRegistrosProductos.Text = (dgvProductos.RowCount - 1).ToString & " Registros"
+            tssRegistrosMarcas.Text = Me.DSMigrador.Tables("Marcas").Rows.Count.ToString & " Registros"
+            tssRegistrosRubros.Text = Me.DSMigrador.Tables("Rubros").Rows.Count.ToString & " Registros"
+            tssRegistrosProductos.Text = Me.DSMigrador.Tables("Productos").Rows.Count.ToString & " Registros"
 
-            tssRegistrosLocalidades.Text = (dgvLocalidades.RowCount - 1).ToString & " Registros"
-            tssRegistrosClientes.Text = (dgvClientes.RowCount - 1).ToString & " Registros"
-            tssRegistrosProveedores.Text = (dgvProveedores.RowCount - 1).ToString & " Registros"
-            tssRegistrosTransportes.Text = (dgvTransportes.RowCount - 1).ToString & " Registros"
+            tssRegistrosLocalidades.Text = Me.DSMigrador.Tables("Localidades").Rows.Count.ToString & " Registros"
+            tssRegistrosClientes.Text = Me.DSMigrador.Tables("Clientes").Rows.Count.ToString & " Registros"
+            tssRegistrosProveedores.Text = Me.DSMigrador.Tables("Proveedores").Rows.Count.ToString & " Registros"
+            tssRegistrosTransportes.Text = Me.DSMigrador.Tables("Transportes").Rows.Count.ToString & " Registros"
 
             pgb.Value = 0
         Catch ex As Exception

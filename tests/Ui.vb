@@ -1,5 +1,5 @@
 ''' <summary>
-''' Lo que comparten las pruebas: responde los cuadros modales (MessageBox, InputBox, FolderBrowserDialog)
+''' Lo que comparten las pruebas: responde los cuadros modales (MessageBox, InputBox)
 ''' que abre el programa, con un Timer que sigue corriendo mientras el cuadro está abierto.
 ''' </summary>
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -50,6 +50,18 @@ Module Ui
         Directory.CreateDirectory(carpeta)
         Environment.CurrentDirectory = carpeta
         Return carpeta
+    End Function
+
+    ''' <summary>
+    ''' Abre el formulario principal con un Settings.txt en una carpeta nueva: Origen es la carpeta
+    ''' dada, Trabajo una carpeta "trabajo" y DBView la del stand-in dbview.exe.
+    ''' </summary>
+    Public Function AbrirMigrador(ByVal origen As String) As Migrador_Nativo.Migrador
+        CarpetaNueva()
+        File.WriteAllLines("Settings.txt", {"Origen=" & origen, "Trabajo=trabajo", "DBView=" & AppDomain.CurrentDomain.BaseDirectory})
+        Dim f As New Migrador_Nativo.Migrador
+        f.Show()
+        Return f
     End Function
 
 End Module
