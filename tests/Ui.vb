@@ -64,4 +64,30 @@ Module Ui
         Return f
     End Function
 
+    ''' <summary>
+    ''' Cadena de conexión con usuario SQL a un catálogo nuevo del stand-in de SQL Server (stubs/SqlServer),
+    ''' que se arranca si no está escuchando en 127.0.0.1:1433.
+    ''' </summary>
+    Public Function ConexionNueva() As String
+        Try
+            Using prueba As New Net.Sockets.TcpClient("127.0.0.1", 1433)
+            End Using
+        Catch ex As Net.Sockets.SocketException
+            Dim bin = AppDomain.CurrentDomain.BaseDirectory
+            Process.Start("mono", String.Format("""{0}"" ""{1}"" ""{2}""", Path.Combine(bin, "SqlServer.exe"), Path.Combine(Path.GetTempPath, "siga-pruebas"), Path.Combine(bin, "SIGA.sql")))
+            Threading.Thread.Sleep(3000)
+        End Try
+        Return "Data Source=.\SQLEXPRESS;Initial Catalog=SIGA_" & Guid.NewGuid.ToString("N") & ";User ID=sa;Password=sa"
+    End Function
+
+    ''' <summary>Lee SIGA con SqlClient, fuera del programa.</summary>
+    Public Function Leer(ByVal conexion As String, ByVal sql As String) As DataTable
+        Dim dt As New DataTable
+        Using cn As New SqlClient.SqlConnection(conexion)
+            cn.Open()
+            dt.Load(New SqlClient.SqlCommand(sql, cn).ExecuteReader)
+        End Using
+        Return dt
+    End Function
+
 End Module
