@@ -197,7 +197,7 @@ Partial Public Class Migrador
 
                     If Not ExisteProducto Then
                         strSQL = Productos_I(CodigoProducto, MidNombre, 0, Provider, IdMarca, 0, IdRubro, IdSubRubro, 0, "IVA", PorcentajeIva, 0, True, True, False, False, "", False, False, descripcion2, False, False, True, True, CInt(IIf(monedaPrecioAlternativo = "D", 2, 1)), False, False, False, "", "", "", "", 0, True, m, 0, 0, "", "", True, False, False, False, "", False, 1, CodProv1, "", "", False, DescuentosCosto1, DescuentosCosto2, DescuentosCosto3, DescuentosPrecio1, DescuentosPrecio2, DescuentosPrecio3, False, Nothing, Nothing, 0, 0, 0, 0, 0, IvaIncluido)
-
+                        Execute(strSQL, CommandType.Text)
                     Else
                         If rdbProductosProveedoresHabituales.Checked Then
                             'Actualizacion de precios historicamente por proveedor

@@ -88,8 +88,8 @@ Module Dbf
                  {"C2", "GOMEZ ANA", "CALLE 2", "", "", "15-222", "", "3.000", "C", "11.111.111", Nothing})
         Escribir(carpeta, "PROVEDOR", {"CODIGO:C:5", "NOMBRE:C:40", "DIRECCION:C:40", "CODPOS:N:4:0", "TELEFONO:C:20", "CELULAR:C:20", "EMAIL:C:40",
                  "FAX:C:20", "TIPOIVA:C:1", "IVA:C:14", "CONDICION:N:1:0", "OBSERV:M"},
-                 {"P0001", "PROVEEDOR UNO", "RUTA 1", 2000, "341-1", "", "uno@prov.com", "", "I", "20-11111111-2 ", 1, "paga a 30 dias"},
-                 {"P0002", "PROVEEDOR DOS", "RUTA 2", 0, "", "", "", "", "M", "", 2, Nothing})
+                 {"P0001", "PROVEEDOR UNO", "RUTA 1", 2000, "341-1", "", "uno@prov.com", "", "I", "20111111112-", 1, "paga a 30 dias"},
+                 {"P0002", "PROVEEDOR DOS", "RUTA 2", 0, "", "", "", "", "M", "0", 2, Nothing})
         Escribir(carpeta, "TRANSPOR", {"NOMBRE:C:40", "DIRECCION:C:40", "CODPOS:N:4:0", "CUITRANSPO:C:13", "TELEFONO:C:20", "TIPOIVA:C:1"},
                  {"EXPRESO SUR", "RUTA 9", 2000, "30-11111111-8", "341-9", "I"}, {"FLETES NORTE", "RUTA 34", 3000, "", "", "E"})
     End Sub
