@@ -41,4 +41,19 @@ Public Class CargaTest
         End Try
     End Sub
 
+    <Fact>
+    Public Sub BuscarCarpetaPoneLaElegidaYCancelarLaVacia()
+        Dim carpeta = CarpetaNueva()
+        Dim f = AbrirMigrador(carpeta)
+        Try
+            f.fbdCarpeta.SelectedPath = carpeta
+            Responder(AddressOf f.btnBuscarCarpeta.PerformClick, DialogResult.OK)
+            Assert.Equal(carpeta, f.txtCarpeta.Text)
+            Responder(AddressOf f.btnBuscarCarpeta.PerformClick, DialogResult.Cancel)
+            Assert.Equal("", f.txtCarpeta.Text)
+        Finally
+            f.Close()
+        End Try
+    End Sub
+
 End Class

@@ -1,5 +1,5 @@
 ''' <summary>
-''' Lo que comparten las pruebas: responde los cuadros modales (MessageBox, InputBox)
+''' Lo que comparten las pruebas: responde los cuadros modales (MessageBox, InputBox, FolderBrowserDialog)
 ''' que abre el programa, con un Timer que sigue corriendo mientras el cuadro está abierto.
 ''' </summary>
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
@@ -15,20 +15,34 @@ Module Ui
     ''' </summary>
     Public Sub Responder(ByVal accion As Action, ByVal ParamArray respuestas() As Object)
         Dim cola As New Queue(Of Object)(respuestas)
-        Dim timer As New Timer With {.Interval = 100}
+        Dim respondidos As New Dictionary(Of Form, Object)
+        Dim timer As New Timer With {.Interval = 200}
         Mensajes.Clear()
         AddHandler timer.Tick,
             Sub()
                 For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray
-                    If Not f.Modal OrElse f.DialogResult <> DialogResult.None Then Continue For
-                    Dim texto = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                    Mensajes.Add(If(texto IsNot Nothing, CStr(texto.GetValue(f)), f.Text))
-                    Dim respuesta = If(cola.Count > 0, cola.Dequeue, DialogResult.Cancel)
+                    ' Mono vuelve a usar el formulario de un cuadro común (FolderBrowserDialog) y no lo cierra
+                    ' con DialogResult: se responde cada vez que se muestra, con un clic de verdad en su botón.
+                    Dim comun As Boolean = f.GetType.Name = "DialogForm"
+                    If Not f.Modal OrElse Not f.Visible Then respondidos.Remove(f) : Continue For
+                    If Not comun AndAlso f.DialogResult <> DialogResult.None Then Continue For
+                    If Not respondidos.ContainsKey(f) Then
+                        Dim texto = f.GetType.GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                        Mensajes.Add(If(texto IsNot Nothing, CStr(texto.GetValue(f)), f.Text))
+                        respondidos(f) = If(cola.Count > 0, cola.Dequeue, DialogResult.Cancel)
+                    End If
+                    Dim respuesta = respondidos(f)
                     If TypeOf respuesta Is String Then
                         Controles(f).OfType(Of TextBox).First.Text = CStr(respuesta)
                         respuesta = DialogResult.OK
                     End If
-                    f.DialogResult = CType(respuesta, DialogResult)
+                    If comun Then
+                        Dim boton = Controles(f).OfType(Of Button).First(Function(b) b.Text = respuesta.ToString)
+                        Dim centro = boton.PointToScreen(New Drawing.Point(boton.Width \ 2, boton.Height \ 2))
+                        Process.Start("xdotool", String.Format("mousemove {0} {1} click 1", centro.X, centro.Y)).WaitForExit()
+                    Else
+                        f.DialogResult = CType(respuesta, DialogResult)
+                    End If
                 Next
             End Sub
         timer.Start()
