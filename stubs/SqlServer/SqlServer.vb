@@ -83,7 +83,7 @@ End Module
 ''' <summary>Una conexión TDS: lee mensajes (paquetes hasta EOM) y contesta con tokens.</summary>
 Friend Class Sesion
 
-    Private Const ParaServidor As Byte = 4
+    Private Const Respuesta As Byte = 4
     Private ReadOnly _red As Stream
     Private _base As SqliteConnection
     Private _transaccion As Long = 0
@@ -149,7 +149,7 @@ Friend Class Sesion
         Do
             Dim n As Integer = Math.Min(4088, datos.Length - desde)
             Dim ultimo As Boolean = desde + n >= datos.Length
-            _red.Write({ParaServidor, CByte(If(ultimo, 1, 0)), CByte((n + 8) >> 8), CByte((n + 8) And 255), 0, 0, numero, 0}, 0, 8)
+            _red.Write({Respuesta, CByte(If(ultimo, 1, 0)), CByte((n + 8) >> 8), CByte((n + 8) And 255), 0, 0, numero, 0}, 0, 8)
             _red.Write(datos, desde, n)
             desde += n
             numero = CByte((numero + 1) Mod 256)
