@@ -63,11 +63,11 @@ Public Class DBF
         File.Copy(Path.Combine(_carpetaOrigen, "ARTNIV2.DBF"), Path.Combine(_carpeta, "ARTNIV2.DBF"), True)
 
         Dim efi = New IO.FileInfo(Path.Combine(_pathDBView, "dbview.exe"))
-        ' The export's source and target are the same working copy of ARTICULO.DBF. Process.Start
-        ' returns without waiting for dbview to exit.
+        ' The export reads the working copy of ARTICULO.DBF and writes a file of its own, so the
+        ' products read below never sees it. Process.Start returns without waiting for dbview to exit.
         Process.Start(efi.FullName, String.Format("""{0}"" /EXPORT:""{1}"" /COLUMNS:CODIGO,DESCRIP,PRECIO,COSTO,SUBRUBRO,MONEDA", _
                                            Path.Combine(_carpeta, "ARTICULO.DBF"), _
-                                           Path.Combine(_carpeta, "ARTICULO.DBF")))
+                                           Path.Combine(_carpeta, "ARTEXPOR.DBF")))
 
         _pgb.Value += 1
 
@@ -184,6 +184,7 @@ Public Class DBF
             _oleDBCommand = cnnConexion.CreateCommand
             ' Every column listed must exist in the table, or Fill throws.
             _oleDBCommand.CommandText = String.Format("SELECT CODIGO, DESCRIP, CODMARCA, MARCA, GRUPO, SUBRUBRO, DESCRIP2, MONEDA, IVA, PRECIO, COSTO, PRECIOOF, FECHAOF, CODIGOPRO, CODPROV, BONICO1, BONICO2, BONICO3, BONICO4, BONICO5, BONVOLC1, BONVOLC2,BONVOLC3,BONVOLP1,BONVOLP2,BONVOLP3,FECHACOSTO, DEUDA, COSTOLISTA, PROVEEDOR FROM ARTICULO", objReader)
+            objReader.Close()
             Dim oleDBAdapter = New OleDbDataAdapter(_oleDBCommand)
             Dim dt = New DataTable
             oleDBAdapter.Fill(dt)
