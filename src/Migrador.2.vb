@@ -287,6 +287,7 @@ Partial Public Class Migrador
         Dim reader As SqlClient.SqlDataReader
         Dim count As Integer = 0
         Dim counter As Integer = 0
+        Dim migradas As Integer = 0
         Dim r As DialogResult
 
         Dim _key As Integer = 0
@@ -331,6 +332,7 @@ Partial Public Class Migrador
                     _sql = Marcas_U(_key, _desc, 0)
                 End If
                 Execute(_sql, CommandType.Text)
+                migradas += 1
             Catch ex As Exception
                 Dim objWriter As IO.StreamWriter
                 objWriter = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
@@ -338,6 +340,7 @@ Partial Public Class Migrador
                 objWriter.WriteLine(ex.Message)
                 objWriter.Close()
                 If Not ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
+                    count = count + 1
                     r = MessageBox.Show(ex.Message & vbCr &
                                        "---------------------------------" & vbCr &
                                        _sql & " sigue?", Me.Text,
@@ -345,7 +348,6 @@ Partial Public Class Migrador
                     If r = DialogResult.No Then
                         Exit For
                     End If
-                    count = count + 1
                 End If
 
             End Try
@@ -357,7 +359,7 @@ Partial Public Class Migrador
         End If
         If r = DialogResult.Yes Then
             myTransaction.Commit()
-            MessageBox.Show(CStr(counter - count) & " Marcas fueron migradas con exito!!!!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(CStr(migradas) & " Marcas fueron migradas con exito!!!!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             pgb.Value = 0
         Else
             Throw New Exception("No se grabaron los registros")
@@ -375,6 +377,7 @@ Partial Public Class Migrador
 
         Dim count As Integer = 0
         Dim counter As Integer = 0
+        Dim migrados As Integer = 0
         Dim r As DialogResult
 
         Dim _key As Integer = 0
@@ -422,6 +425,7 @@ Partial Public Class Migrador
                     _sql = SubRubros_U(_key, _rubro, _desc)
                 End If
                 Execute(_sql, CommandType.Text)
+                migrados += 1
             Catch ex As Exception
                 Dim objWriter As IO.StreamWriter
                 objWriter = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
@@ -429,6 +433,7 @@ Partial Public Class Migrador
                 objWriter.WriteLine(ex.Message)
                 objWriter.Close()
                 If Not ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
+                    count = count + 1
                     r = MessageBox.Show(ex.Message & vbCr &
                                        "---------------------------------" & vbCr &
                                        _sql & " sigue?", Me.Text,
@@ -436,7 +441,6 @@ Partial Public Class Migrador
                     If r = DialogResult.No Then
                         Exit For
                     End If
-                    count = count + 1
                 End If
 
             End Try
@@ -448,7 +452,7 @@ Partial Public Class Migrador
         End If
         If r = DialogResult.Yes Then
             myTransaction.Commit()
-            MessageBox.Show(CStr(counter - count) & " Rubros fueron migrados con exito!!!!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(CStr(migrados) & " Rubros fueron migrados con exito!!!!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             pgb.Value = 0
         Else
             Throw New Exception("No se grabaron los registros")

@@ -20,6 +20,7 @@ Partial Public Class Migrador
         Dim ExisteProducto As Boolean
         Dim ExisteProveedor As Boolean
         Dim CantidadMigrados As Integer = 0
+        Dim ProductosMigrados As Integer = 0
         Dim m As Integer = 1
         Dim k As Integer = 0
         k = 0
@@ -355,7 +356,7 @@ Partial Public Class Migrador
                         Next
 
                         If Not IsDBNull(matProductos("FECHACOSTO")) Then
-                            If IsDate(Date.Parse(matProductos("FECHACOSTO").ToString)) Then
+                            If IsDate(matProductos("FECHACOSTO").ToString) Then
                                 fechaStock = Date.Parse(matProductos("FECHACOSTO").ToString)
                             Else
                                 fechaStock = Date.Now
@@ -525,6 +526,7 @@ Partial Public Class Migrador
                             End If
                         End If
                     End If
+                    ProductosMigrados += 1
                 End If
             Catch ex As Exception
                 Dim objReporteExcepciones As StreamWriter = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
@@ -532,11 +534,10 @@ Partial Public Class Migrador
                 objReporteExcepciones.WriteLine(ex.Message)
                 objReporteExcepciones.Close()
                 If Not ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
+                    CantidadMigrados += 1
                     If MessageBox.Show(ex.Message & vbCr & _
                         "---------------------------------" & vbCr & strSQL & " sigue?", Me.Text, _
                         MessageBoxButtons.YesNo) = DialogResult.No Then Exit For
-
-                    CantidadMigrados += 1
                 End If
             End Try
 
@@ -549,7 +550,7 @@ Partial Public Class Migrador
         If objDialogo = DialogResult.Yes Then
             ' hace commit
             myTransaction.Commit()
-            MessageBox.Show(CStr(k - CantidadMigrados) & " Productos fueron migrados con exito!!!!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(CStr(ProductosMigrados) & " Productos fueron migrados con exito!!!!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             pgb.Value = 0
         Else
             Throw New Exception("No se grabaron los registros")

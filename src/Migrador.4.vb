@@ -88,6 +88,7 @@ Partial Public Class Migrador
                 End If
 
                 Execute(SQL, CommandType.Text)
+                If Not Existe Then ContReg += 1
 
             Catch Ex As Exception
 
@@ -98,8 +99,8 @@ Partial Public Class Migrador
                 Texto1.Close()
 
                 If Not Ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
-                    If MessageBox.Show(Ex.Message & vbCr & "---------------------------------" & vbCr & SQL & " sigue?", Me.Text, MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then Exit For
                     ContErrores += 1
+                    If MessageBox.Show(Ex.Message & vbCr & "---------------------------------" & vbCr & SQL & " sigue?", Me.Text, MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then Exit For
                 End If
 
             Finally
@@ -114,7 +115,7 @@ Partial Public Class Migrador
         If resp = DialogResult.Yes Then
             myTransaction.Commit()
 
-            MessageBox.Show(String.Concat((ContRegistros - ContErrores).ToString, " Localidades fueron migradas con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(String.Concat(ContReg.ToString, " Localidades fueron migradas con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
 
             pgb.Value = 0
         Else
@@ -234,9 +235,10 @@ Partial Public Class Migrador
                     Case "N" : IdCondicionIva = 3 ' RESPONSABLE NO INSCRIPTO
                     Case "M" : IdCondicionIva = 6 ' MONOTRIBUTOS
                     Case "E" : IdCondicionIva = 4 ' EXENTOS
+                    Case Else : IdCondicionIva = 0
                 End Select
 
-                Cuit = "" : Cuit = Microsoft.VisualBasic.Mid(dr("IVA").ToString, 1, Len(dr("IVA").ToString) - 1) : Cuit = Cuit.Trim.Replace("-", "")
+                Cuit = "" : Cuit = Microsoft.VisualBasic.Mid(dr("IVA").ToString, 1, Max(0, Len(dr("IVA").ToString) - 1)) : Cuit = Cuit.Trim.Replace("-", "")
                 If Cuit.Length = 11 Then
                     If Not EsCuitValido(Cuit) Then Cuit = ""
                 Else
@@ -245,9 +247,9 @@ Partial Public Class Migrador
 
 
                 IdCondicionGanancias = 0
-                If Integer.Parse(dr("CONDICION").ToString.Trim) = 1 Then
+                If Val(dr("CONDICION").ToString) = 1 Then
                     IdCondicionGanancias = 1 ' INS
-                ElseIf Integer.Parse(dr("CONDICION").ToString.Trim) = 2 Then
+                ElseIf Val(dr("CONDICION").ToString) = 2 Then
                     IdCondicionGanancias = 3 ' NO INSC
                 Else
                     IdCondicionGanancias = 0 ' NO ALCANCADO
@@ -270,6 +272,7 @@ Partial Public Class Migrador
                 End If
 
                 Execute(SQL, CommandType.Text)
+                ContReg += 1
 
             Catch Ex As Exception
 
@@ -280,8 +283,8 @@ Partial Public Class Migrador
                 Texto1.Close()
 
                 If Not Ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
-                    If MessageBox.Show(Ex.Message & vbCr & "---------------------------------" & vbCr & SQL & " sigue?", Me.Text, MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then Exit For
                     ContErrores += 1
+                    If MessageBox.Show(Ex.Message & vbCr & "---------------------------------" & vbCr & SQL & " sigue?", Me.Text, MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then Exit For
                 End If
             Finally
 
@@ -294,7 +297,7 @@ Partial Public Class Migrador
         If resp = DialogResult.Yes Then
             myTransaction.Commit()
 
-            Dim tot As Integer = ContRegistros - ContErrores
+            Dim tot As Integer = ContReg
             MessageBox.Show(String.Concat(tot.ToString, " Proveedores fueron migrados con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
 
             pgb.Value = 0
@@ -381,6 +384,7 @@ Partial Public Class Migrador
                     Case "N" : IdCondicionIva = 3 ' RESPONSABLE NO INSCRIPTO
                     Case "M" : IdCondicionIva = 6 ' MONOTRIBUTOS
                     Case "E" : IdCondicionIva = 4 ' EXENTOS
+                    Case Else : IdCondicionIva = 0
                 End Select
 
                 If Not Existe Then
@@ -390,6 +394,7 @@ Partial Public Class Migrador
                     SQL = Module1.Transportistas_U(IdTransportista, dr("NOMBRE").ToString, dr("DIRECCION").ToString, Integer.Parse(dr("CODPOS").ToString), dr("CUITRANSPO").ToString.Trim.Replace("-", ""), dr("TELEFONO").ToString, IdCondicionIva, "")
                 End If
                 Execute(SQL, CommandType.Text)
+                ContReg += 1
 
             Catch Ex As Exception
 
@@ -400,8 +405,8 @@ Partial Public Class Migrador
                 Texto1.Close()
 
                 If Not Ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
-                    If MessageBox.Show(Ex.Message & vbCr & "---------------------------------" & vbCr & SQL & " sigue?", Me.Text, MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then Exit For
                     ContErrores += 1
+                    If MessageBox.Show(Ex.Message & vbCr & "---------------------------------" & vbCr & SQL & " sigue?", Me.Text, MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then Exit For
                 End If
 
             Finally
@@ -416,7 +421,7 @@ Partial Public Class Migrador
         If resp = DialogResult.Yes Then
             myTransaction.Commit()
 
-            MessageBox.Show(String.Concat((ContRegistros - ContErrores).ToString, " Transportes fueron migrados con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(String.Concat(ContReg.ToString, " Transportes fueron migrados con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             pgb.Value = 0
         Else
             Throw New Exception("No se grabaron los registros")

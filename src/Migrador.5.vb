@@ -131,8 +131,8 @@ Partial Public Class Migrador
                 ' Los demás campos usando los valores por Default
 
                 If String.IsNullOrEmpty(Row("CODIGO").ToString.Trim) Then
-                    ' Rows with an empty CODIGO are skipped but have already been counted in
-                    ' mContador. That count feeds the success total.
+                    ' Rows with an empty CODIGO are skipped. They have already been counted in
+                    ' mContador, which only drives the progress bar.
                     Continue For
                 End If
 
@@ -213,6 +213,8 @@ Partial Public Class Migrador
                         mTipoIva = 6
                     Case "E"
                         mTipoIva = 4
+                    Case Else
+                        mTipoIva = 0
                 End Select
 
                 TipoDoc = ""
@@ -290,6 +292,7 @@ Partial Public Class Migrador
                     mSql = Clientes_I(mContador1, mContador1, Strings.Left(nombre.Trim.Replace("'", "´"), 100), Strings.Left(nombrefant.Trim.Replace("'", "´"), 100), Strings.Left(direccion.Trim.Replace("'", "´"), 100), mCodPos, Strings.Left(telefono.Trim.Replace("'", "´"), 100), Date.Today, 0, Strings.Left(email.Trim.Replace("'", "´"), 50), Strings.Left(celular.Trim.Replace("'", "´"), 100), "", "", "", "", mCodPos, Date.Today, Date.Today, 0.0, 0, 1, CShort(mTipoIva), mCuit, "COD", "1", "", 0, "General", 0.0, 0, 0, 0, True, "", 0, 0, "", False, False, False, 0, 0, 0.0, 0.0, 0, 0, "", "", TipoDoc, NroDoc, 0, "", 0)
                 End If
                 Execute(mSql, Data.CommandType.Text)
+                ContadorRegistrosMigrado += 1
             Catch ex As Exception
                 ' Every failing row is appended to Migrador_Log.txt in the current directory,
                 ' including the ignored primary-key errors.
@@ -298,12 +301,12 @@ Partial Public Class Migrador
                 sw.WriteLine(ex.Message)
                 sw.Close()
                 ' Duplicate-key failures are recognised by the Spanish SQL Server message text.
-                ' They are neither shown nor counted, and the row is treated as migrated.
+                ' They are neither shown nor counted as failures.
                 If Not ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
+                    ContadorRegistrosNoMigrados += 1
                     If MessageBox.Show(ex.Message & vbCr & "---------------------------------" & vbCr & mSql & " sigue?", Me.Text, MessageBoxButtons.YesNo) = Windows.Forms.DialogResult.No Then
                         Exit For
                     End If
-                    ContadorRegistrosNoMigrados += 1
                 End If
             End Try
         Next
@@ -317,9 +320,8 @@ Partial Public Class Migrador
         ' accepts the failures.
         If respuesta = DialogResult.Yes Then
             myTransaction.Commit()
-            ' The total is every row processed minus the counted failures. Skipped rows and
-            ' duplicate-key rows therefore appear as migrated.
-            MessageBox.Show((mContador - ContadorRegistrosNoMigrados).ToString + " Clientes fueron migrados con exito!!!!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            ' The total counts the rows written. Skipped rows and duplicate-key rows are left out.
+            MessageBox.Show(ContadorRegistrosMigrado.ToString + " Clientes fueron migrados con exito!!!!", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             pgb.Value = 0
         Else
             ' No Commit occurs on this path. The caller receives the exception with the
@@ -385,11 +387,13 @@ Partial Public Class Migrador
         Acumulacion += Digitos(8) * 3
         Acumulacion += Digitos(9) * 2
         ' The check digit gets weight 1. This lets the whole 11-digit sum be tested for
-        ' divisibility by 11 instead of computing the expected digit.
+        ' divisibility by 11 instead of computing the expected digit, except when step 5 gives
+        ' 10 (the first ten digits leave remainder 1): then the check digit is 9.
         Acumulacion += Digitos(10) * 1
+        If (Acumulacion - Digitos(10)) Mod 11 = 1 Then Return Digitos(10) = 9
 
-        ' Acumulacion is Decimal, so dividing by 11 keeps the fraction. The CUIT is valid only
-        ' when the weighted sum is an exact multiple of 11. Example: 20111111112 gives
+        ' Acumulacion is Decimal, so dividing by 11 keeps the fraction. Otherwise the CUIT is valid
+        ' only when the weighted sum is an exact multiple of 11. Example: 20111111112 gives
         ' 10+0+3+2+7+6+5+4+3+2+2 = 44, and 44/11 = 4, so it is valid.
         Acumulacion = Acumulacion / 11
 

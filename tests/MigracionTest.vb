@@ -44,7 +44,7 @@ Public Class MigracionTest
         f.Close()
     End Sub
 
-    Private Function ProductosCon(ByVal modo As Func(Of Migrador_Nativo.Migrador, RadioButton)) As Migrador_Nativo.Migrador
+    Private Function ProductosCon(ByVal modo As Func(Of Migrador_Nativo.Migrador, RadioButton), Optional ByVal antes As Action(Of DataTable) = Nothing) As Migrador_Nativo.Migrador
         Dim f = Cargado()
         Leer(_conexion, "INSERT INTO Sucursales (IdSucursal, Descripcion) VALUES (1, 'Central')")
         Leer(_conexion, "INSERT INTO Sucursales (IdSucursal, Descripcion) VALUES (2, 'Norte')")
@@ -52,6 +52,7 @@ Public Class MigracionTest
         Migrar(f, f.tbpRubros)
         Migrar(f, f.tbpProveedores)
         modo(f).Checked = True
+        If antes IsNot Nothing Then antes(f.DSMigrador.Tables("Productos"))
         Migrar(f, f.tbpProductos)
         Assert.Equal({"2 Productos fueron migrados con exito!!!!"}, Mensajes)
         Return f
@@ -64,6 +65,19 @@ Public Class MigracionTest
         Assert.Equal({"A1|1|60|50.25|8|11|22", "A1|2|60|50.25|8|11|22", "A2|1|7|5|4|0|0", "A2|2|7|5|4|0|0"}, Filas("SELECT IdProducto, IdSucursal, CostoLista, CostoReposicion, StockMinimo, StockOptimo, StockMaximo FROM ProductosSucursales ORDER BY IdProducto, IdSucursal"))
         Assert.Equal({"A1|1|100.5", "A1|2|100.5", "A2|1|10", "A2|2|10"}, Filas("SELECT IdProducto, IdSucursal, Precio FROM ProductosSucursalesPrecios ORDER BY IdProducto, IdSucursal"))
         Assert.Equal({"1|A1|M-1|60|-5", "2|A1|M-1|0|0", "2|A2|T-2|7|0"}, Filas("SELECT IdProveedor, IdProducto, CodigoProductoProveedor, CostoLista, Descuento1 FROM ProductosProveedores ORDER BY IdProveedor, IdProducto"))
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ProductoConFechaDeCostoIlegibleTomaLaDeHoy()
+        Dim f = ProductosCon(Function(m) m.rdbProductosYRelacionados,
+                             Sub(productos)
+                                 ' FECHACOSTO como campo de texto, vacío en A1.
+                                 productos.Columns.Remove("FECHACOSTO")
+                                 productos.Columns.Add("FECHACOSTO", GetType(String))
+                                 productos.Rows(0)("FECHACOSTO") = ""
+                             End Sub)
+        Assert.Equal(Date.Today, CDate(Leer(_conexion, "SELECT FechaModificacion FROM ProductosSucursales WHERE IdProducto = 'A1'").Rows(0)(0)).Date)
         f.Close()
     End Sub
 
@@ -136,13 +150,37 @@ Public Class MigracionTest
     <Fact>
     Public Sub UnaFilaQueFallaSeRegistraYNoConfirmarDeshaceTodo()
         Dim f = Cargado()
-        f.DSMigrador.Tables("Proveedores").Rows(1)("CONDICION") = DBNull.Value
-        Migrar(f, f.tbpProveedores, DialogResult.Yes, DialogResult.No, DialogResult.OK)
-        Assert.EndsWith(" sigue?", Mensajes(0))
-        Assert.Equal({"No se migraron 1 Proveedores. Confirma la actualización ?", "No se grabaron los registros"}, Mensajes.Skip(1))
+        Dim noSeGraba = Sub(solapa As TabPage, tabla As String, sigue As DialogResult, confirmacion As String)
+                            Migrar(f, solapa, sigue, DialogResult.No, DialogResult.OK)
+                            Assert.EndsWith(" sigue?", Mensajes(0))
+                            Assert.Equal({confirmacion, "No se grabaron los registros"}, Mensajes.Skip(1))
+                            Assert.Empty(Filas("SELECT * FROM " & tabla))
+                        End Sub
+        f.DSMigrador.Tables("Proveedores").Rows(1)("NOMBRE") = DBNull.Value
+        noSeGraba(f.tbpProveedores, "Proveedores", DialogResult.Yes, "No se migraron 1 Proveedores. Confirma la actualización ?")
         Assert.Contains("SELECT COUNT(*) as registros from Proveedores", File.ReadAllText("Migrador_Log.txt"))
-        Assert.Empty(Filas("SELECT * FROM Proveedores"))
         Assert.Empty(Filas("SELECT * FROM CategoriasProveedores"))
+        ' "No" a "sigue?" corta la corrida, y la fila que falló cuenta igual para la confirmación.
+        f.DSMigrador.Tables("Productos").Rows(0)("DESCRIP") = DBNull.Value
+        noSeGraba(f.tbpProductos, "Productos", DialogResult.No, "No se migraron 1 Productos. Confirma la actualizacion ?")
+        f.DSMigrador.Tables("Clientes").Rows(0)("CODPOS") = "99999999999"
+        noSeGraba(f.tbpClientes, "Clientes", DialogResult.No, "No se migraron 1 Clientes. Confirma la actualización ?")
+        f.Close()
+    End Sub
+
+    <Fact>
+    Public Sub TipoIvaDesconocidoNoHeredaElAnteriorYSinCuitNoFalla()
+        Dim f = Cargado()
+        f.DSMigrador.Tables("Clientes").Rows(1)("TIPOIVA") = "X"
+        f.DSMigrador.Tables("Proveedores").Rows(0)("IVA") = ""
+        f.DSMigrador.Tables("Proveedores").Rows(1)("TIPOIVA") = ""
+        f.DSMigrador.Tables("Transportes").Rows(1)("TIPOIVA") = "Z"
+        Migrar(f, f.tbpClientes)
+        Migrar(f, f.tbpProveedores)
+        Migrar(f, f.tbpTransportes)
+        Assert.Equal({"2|2", "3|0"}, Filas("SELECT IdCliente, TipoIVA FROM Clientes ORDER BY IdCliente"))
+        Assert.Equal({"1||2", "2||0"}, Filas("SELECT IdProveedor, Cuit, IdCondicionIva FROM Proveedores ORDER BY IdProveedor"))
+        Assert.Equal({"361|2", "362|0"}, Filas("SELECT IdTransportista, IdCondicionIva FROM Transportistas ORDER BY IdTransportista"))
         f.Close()
     End Sub
 
