@@ -63,8 +63,8 @@ Public Class DBF
         File.Copy(Path.Combine(_carpetaOrigen, "ARTNIV2.DBF"), Path.Combine(_carpeta, "ARTNIV2.DBF"), True)
 
         Dim efi = New IO.FileInfo(Path.Combine(_pathDBView, "dbview.exe"))
-        ' The export reads the working copy of ARTICULO.DBF and writes a file of its own, so the
-        ' products read below never sees it. Process.Start returns without waiting for dbview to exit.
+        ' The export reads the working copy of ARTICULO.DBF and writes a file of its own, so
+        ' GetProductos never reads the export. Process.Start returns without waiting for dbview.
         Process.Start(efi.FullName, String.Format("""{0}"" /EXPORT:""{1}"" /COLUMNS:CODIGO,DESCRIP,PRECIO,COSTO,SUBRUBRO,MONEDA", _
                                            Path.Combine(_carpeta, "ARTICULO.DBF"), _
                                            Path.Combine(_carpeta, "ARTEXPOR.DBF")))
