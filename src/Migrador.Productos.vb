@@ -4,7 +4,7 @@ Imports System.Data.SqlClient
 Partial Public Class Migrador
     Inherits System.Windows.Forms.Form
 
-#Region "Procedimientos comunes"
+#Region "Migrar Productos"
 
     Public Sub MigrarProductos()
         CreateConnection()
@@ -16,14 +16,13 @@ Partial Public Class Migrador
         myCommand.CommandType = CommandType.Text
 
         Dim objDialogo As DialogResult
-        Dim Provider As String
+        Dim CodigoAlternativo As String
         Dim ExisteProducto As Boolean
         Dim ExisteProveedor As Boolean
-        Dim CantidadMigrados As Integer = 0
+        Dim CantidadNoMigrados As Integer = 0
         Dim ProductosMigrados As Integer = 0
-        Dim m As Integer = 1
+        Dim CantidadMinima As Integer = 1
         Dim k As Integer = 0
-        k = 0
         Dim fechaStock As Date
         Dim CostoLista As Decimal
         Dim SqlDR As SqlDataReader
@@ -44,15 +43,14 @@ Partial Public Class Migrador
         Dim CostoDescuento3 As Decimal
         Dim CostoDescuento4 As Decimal
         Dim CostoDescuento5 As Decimal
-        Dim objCodificador As New System.Text.UTF8Encoding
         Dim PrecioAlternativo As Integer = 0
-        Provider = ""
+        CodigoAlternativo = ""
         Dim IvaIncluido As String = ""
-        Dim MidNombre As String
+        Dim Descripcion As String
         Dim PorcentajeIva As Decimal = 0
 
         strSQL = "SELECT COUNT(*) as registros from Sucursales"
-        myCommand2 = New SqlCommand(strSQL, CType(myConnection, SqlConnection), CType(myTransaction, SqlTransaction))
+        myCommand2 = New SqlCommand(strSQL, myConnection, myTransaction)
 
         SqlDR = myCommand2.ExecuteReader
         SqlDR.Read()
@@ -65,7 +63,6 @@ Partial Public Class Migrador
         pgb.Minimum = 0
         pgb.Value = 0
         Dim CodigoProducto As String
-        strSQL = "SELECT COUNT(*) as registros from Sucursales"
 
         For Each matProductos As DataRow In Me.DSMigrador.Tables("Productos").Rows
             Application.DoEvents()
@@ -90,7 +87,7 @@ Partial Public Class Migrador
 
                     strSQL = "SELECT COUNT(*) as registros from Productos "
                     strSQL = strSQL & " WHERE IdProducto = @IdProducto"
-                    myCommand2 = New SqlCommand(strSQL, CType(myConnection, SqlConnection), CType(myTransaction, SqlTransaction))
+                    myCommand2 = New SqlCommand(strSQL, myConnection, myTransaction)
                     myCommand2.Parameters.AddWithValue("@IdProducto", CodigoProducto)
                     SqlDR = myCommand2.ExecuteReader
                     SqlDR.Read()
@@ -99,7 +96,7 @@ Partial Public Class Migrador
                     SqlDR = Nothing
                     myCommand2 = Nothing
 
-                    m = 1
+                    CantidadMinima = 1
                     drMarca = Nothing
                     If Not IsDBNull(matProductos("GRUPO")) Then ' Marca va a Grupo
                         drMarca = GetMarca(matProductos("GRUPO").ToString.Replace("'", ""))
@@ -129,8 +126,8 @@ Partial Public Class Migrador
                         monedaPrecioAlternativo = matProductos("MONEDA").ToString
                     End If
 
-                    MidNombre = Strings.Left(matProductos("DESCRIP").Trim.Replace("'", "´"), 60)
-                    MidNombre = MidNombre.Replace("Ð", "Ñ").Replace(",", ".").Replace("║", "º").Replace("░", "°").Replace("▄", "Ü")
+                    Descripcion = Strings.Left(matProductos("DESCRIP").Trim.Replace("'", "´"), 60)
+                    Descripcion = Descripcion.Replace("Ð", "Ñ").Replace(",", ".").Replace("║", "º").Replace("░", "°").Replace("▄", "Ü")
 
                     If Not String.IsNullOrEmpty(matProductos("DESCRIP2").ToString) Then
                         descripcion2 = Strings.Left(matProductos("DESCRIP2").Trim.Replace("'", "´"), 300)
@@ -197,14 +194,14 @@ Partial Public Class Migrador
                     End If
 
                     If Not ExisteProducto Then
-                        strSQL = Productos_I(CodigoProducto, MidNombre, 0, Provider, IdMarca, 0, IdRubro, IdSubRubro, 0, "IVA", PorcentajeIva, 0, True, True, False, False, "", False, False, descripcion2, False, False, True, True, CInt(IIf(monedaPrecioAlternativo = "D", 2, 1)), False, False, False, "", "", "", "", 0, True, m, 0, 0, "", "", True, False, False, False, "", False, 1, CodProv1, "", "", False, DescuentosCosto1, DescuentosCosto2, DescuentosCosto3, DescuentosPrecio1, DescuentosPrecio2, DescuentosPrecio3, False, Nothing, Nothing, 0, 0, 0, 0, 0, IvaIncluido)
+                        strSQL = Productos_I(CodigoProducto, Descripcion, 0, CodigoAlternativo, IdMarca, 0, IdRubro, IdSubRubro, 0, "IVA", PorcentajeIva, 0, True, True, False, False, "", False, False, descripcion2, False, False, True, True, CInt(IIf(monedaPrecioAlternativo = "D", 2, 1)), False, False, False, "", "", "", "", 0, True, CantidadMinima, 0, 0, "", "", True, False, False, False, "", False, 1, CodProv1, "", "", False, DescuentosCosto1, DescuentosCosto2, DescuentosCosto3, DescuentosPrecio1, DescuentosPrecio2, DescuentosPrecio3, False, Nothing, Nothing, 0, 0, 0, 0, 0, IvaIncluido)
                         Execute(strSQL, CommandType.Text)
                     Else
                         If rdbProductosProveedoresHabituales.Checked Then
                             'Actualizacion de precios historicamente por proveedor
                             strSQL = "SELECT COUNT(*) as registros from Proveedores "
                             strSQL = strSQL & " WHERE IdProveedorNativo = @IdProveedorNativo"
-                            myCommand2 = New SqlCommand(strSQL, CType(myConnection, SqlConnection), CType(myTransaction, SqlTransaction))
+                            myCommand2 = New SqlCommand(strSQL, myConnection, myTransaction)
                             myCommand2.Parameters.AddWithValue("@IdProveedorNativo", matProductos("CODPROV").ToString)
                             SqlDR = myCommand2.ExecuteReader
                             SqlDR.Read()
@@ -250,30 +247,30 @@ Partial Public Class Migrador
                                     CostoLista = 0
                                 End If
 
-                                Dim ProsiguePrv1 As String = String.Empty
-                                Dim ProsiguePrv2 As String = String.Empty
-                                Dim ProsiguePrv3 As String = String.Empty
-                                Dim ProsiguePrv4 As String = String.Empty
-                                Dim ProsiguePrv5 As String = String.Empty
-                                ProsiguePrv5 = matProductos("PROVEEDOR").ToString
-                                If ProsiguePrv5 <> "" Then
-                                    If ProsiguePrv5.Length = 5 Then
-                                        ProsiguePrv1 = ProsiguePrv5.Substring(0, 5)
+                                Dim ProveedorNativo1 As String = String.Empty
+                                Dim ProveedorNativo2 As String = String.Empty
+                                Dim ProveedorNativo3 As String = String.Empty
+                                Dim ProveedorNativo4 As String = String.Empty
+                                Dim ProveedoresNativos As String = String.Empty
+                                ProveedoresNativos = matProductos("PROVEEDOR").ToString
+                                If ProveedoresNativos <> "" Then
+                                    If ProveedoresNativos.Length = 5 Then
+                                        ProveedorNativo1 = ProveedoresNativos.Substring(0, 5)
                                     Else
-                                        If ProsiguePrv5.Length = 10 Then
-                                            ProsiguePrv1 = ProsiguePrv5.Substring(0, 5)
-                                            ProsiguePrv2 = ProsiguePrv5.Substring(5, 5)
+                                        If ProveedoresNativos.Length = 10 Then
+                                            ProveedorNativo1 = ProveedoresNativos.Substring(0, 5)
+                                            ProveedorNativo2 = ProveedoresNativos.Substring(5, 5)
                                         Else
-                                            If ProsiguePrv5.Length = 15 Then
-                                                ProsiguePrv1 = ProsiguePrv5.Substring(0, 5)
-                                                ProsiguePrv2 = ProsiguePrv5.Substring(5, 5)
-                                                ProsiguePrv3 = ProsiguePrv5.Substring(10, 5)
+                                            If ProveedoresNativos.Length = 15 Then
+                                                ProveedorNativo1 = ProveedoresNativos.Substring(0, 5)
+                                                ProveedorNativo2 = ProveedoresNativos.Substring(5, 5)
+                                                ProveedorNativo3 = ProveedoresNativos.Substring(10, 5)
                                             Else
-                                                If ProsiguePrv5.Length = 20 Then
-                                                    ProsiguePrv1 = ProsiguePrv5.Substring(0, 5)
-                                                    ProsiguePrv2 = ProsiguePrv5.Substring(5, 5)
-                                                    ProsiguePrv3 = ProsiguePrv5.Substring(10, 5)
-                                                    ProsiguePrv4 = ProsiguePrv5.Substring(15, 5)
+                                                If ProveedoresNativos.Length = 20 Then
+                                                    ProveedorNativo1 = ProveedoresNativos.Substring(0, 5)
+                                                    ProveedorNativo2 = ProveedoresNativos.Substring(5, 5)
+                                                    ProveedorNativo3 = ProveedoresNativos.Substring(10, 5)
+                                                    ProveedorNativo4 = ProveedoresNativos.Substring(15, 5)
                                                 End If
                                             End If
                                         End If
@@ -284,8 +281,8 @@ Partial Public Class Migrador
                                 strSQL = ProductosProveedores_I(CodProv1, CodigoProducto, matProductos("CODIGOPRO").ToString, 0, Nothing, CostoLista, CostoDescuento1, CostoDescuento2, CostoDescuento3, CostoDescuento4, CostoDescuento5, 0)
                                 Execute(strSQL, CommandType.Text)
 
-                                If ProsiguePrv2 <> "" Then
-                                    CodProv2 = GetIdProveedor(ProsiguePrv2)
+                                If ProveedorNativo2 <> "" Then
+                                    CodProv2 = GetIdProveedor(ProveedorNativo2)
                                     If CodProv2 <> 0 Then
                                         strSQL = ProductosProveedores_D(CodProv2, CodigoProducto)
                                         Execute(strSQL, CommandType.Text)
@@ -294,9 +291,9 @@ Partial Public Class Migrador
                                     End If
                                 End If
 
-                                If ProsiguePrv3 <> "" Then
+                                If ProveedorNativo3 <> "" Then
 
-                                    CodProv3 = GetIdProveedor(ProsiguePrv3)
+                                    CodProv3 = GetIdProveedor(ProveedorNativo3)
                                     If CodProv3 <> 0 Then
                                         strSQL = ProductosProveedores_D(CodProv3, CodigoProducto)
                                         Execute(strSQL, CommandType.Text)
@@ -305,8 +302,8 @@ Partial Public Class Migrador
                                     End If
                                 End If
 
-                                If ProsiguePrv4 <> "" Then
-                                    Dim CodProv4 As Long = GetIdProveedor(ProsiguePrv4)
+                                If ProveedorNativo4 <> "" Then
+                                    Dim CodProv4 As Long = GetIdProveedor(ProveedorNativo4)
                                     If CodProv4 <> 0 Then
                                         strSQL = ProductosProveedores_D(CodProv4, CodigoProducto)
                                         Execute(strSQL, CommandType.Text)
@@ -316,7 +313,7 @@ Partial Public Class Migrador
                                 End If
                             End If
                         Else
-                            strSQL = Productos_U(CodigoProducto, MidNombre, IdMarca, IdRubro, IdSubRubro, PorcentajeIva, descripcion2, DescuentosCosto1, DescuentosCosto2, DescuentosCosto3, DescuentosPrecio1, DescuentosPrecio2, DescuentosPrecio3, CodProv1, IvaIncluido)
+                            strSQL = Productos_U(CodigoProducto, Descripcion, IdMarca, IdRubro, IdSubRubro, PorcentajeIva, descripcion2, DescuentosCosto1, DescuentosCosto2, DescuentosCosto3, DescuentosPrecio1, DescuentosPrecio2, DescuentosPrecio3, CodProv1, IvaIncluido)
                             Execute(strSQL, CommandType.Text)
                         End If
                     End If
@@ -388,7 +385,7 @@ Partial Public Class Migrador
                         'Actualizacion de precios historicamente por proveedor
                         strSQL = "SELECT COUNT(*) as registros from Proveedores "
                         strSQL = strSQL & " WHERE IdProveedorNativo = @IdProveedorNativo"
-                        myCommand2 = New SqlCommand(strSQL, CType(myConnection, SqlConnection), CType(myTransaction, SqlTransaction))
+                        myCommand2 = New SqlCommand(strSQL, myConnection, myTransaction)
                         myCommand2.Parameters.AddWithValue("@IdProveedorNativo", matProductos("CODPROV").ToString)
                         SqlDR = myCommand2.ExecuteReader
                         SqlDR.Read()
@@ -435,30 +432,30 @@ Partial Public Class Migrador
                                 CostoLista = 0
                             End If
 
-                            Dim ProsiguePrv1 As String = String.Empty
-                            Dim ProsiguePrv2 As String = String.Empty
-                            Dim ProsiguePrv3 As String = String.Empty
-                            Dim ProsiguePrv4 As String = String.Empty
-                            Dim ProsiguePrv5 As String = String.Empty
-                            ProsiguePrv5 = matProductos("PROVEEDOR").ToString
-                            If ProsiguePrv5 <> "" Then
-                                If ProsiguePrv5.Length = 5 Then
-                                    ProsiguePrv1 = ProsiguePrv5.Substring(0, 5)
+                            Dim ProveedorNativo1 As String = String.Empty
+                            Dim ProveedorNativo2 As String = String.Empty
+                            Dim ProveedorNativo3 As String = String.Empty
+                            Dim ProveedorNativo4 As String = String.Empty
+                            Dim ProveedoresNativos As String = String.Empty
+                            ProveedoresNativos = matProductos("PROVEEDOR").ToString
+                            If ProveedoresNativos <> "" Then
+                                If ProveedoresNativos.Length = 5 Then
+                                    ProveedorNativo1 = ProveedoresNativos.Substring(0, 5)
                                 Else
-                                    If ProsiguePrv5.Length = 10 Then
-                                        ProsiguePrv1 = ProsiguePrv5.Substring(0, 5)
-                                        ProsiguePrv2 = ProsiguePrv5.Substring(5, 5)
+                                    If ProveedoresNativos.Length = 10 Then
+                                        ProveedorNativo1 = ProveedoresNativos.Substring(0, 5)
+                                        ProveedorNativo2 = ProveedoresNativos.Substring(5, 5)
                                     Else
-                                        If ProsiguePrv5.Length = 15 Then
-                                            ProsiguePrv1 = ProsiguePrv5.Substring(0, 5)
-                                            ProsiguePrv2 = ProsiguePrv5.Substring(5, 5)
-                                            ProsiguePrv3 = ProsiguePrv5.Substring(10, 5)
+                                        If ProveedoresNativos.Length = 15 Then
+                                            ProveedorNativo1 = ProveedoresNativos.Substring(0, 5)
+                                            ProveedorNativo2 = ProveedoresNativos.Substring(5, 5)
+                                            ProveedorNativo3 = ProveedoresNativos.Substring(10, 5)
                                         Else
-                                            If ProsiguePrv5.Length = 20 Then
-                                                ProsiguePrv1 = ProsiguePrv5.Substring(0, 5)
-                                                ProsiguePrv2 = ProsiguePrv5.Substring(5, 5)
-                                                ProsiguePrv3 = ProsiguePrv5.Substring(10, 5)
-                                                ProsiguePrv4 = ProsiguePrv5.Substring(15, 5)
+                                            If ProveedoresNativos.Length = 20 Then
+                                                ProveedorNativo1 = ProveedoresNativos.Substring(0, 5)
+                                                ProveedorNativo2 = ProveedoresNativos.Substring(5, 5)
+                                                ProveedorNativo3 = ProveedoresNativos.Substring(10, 5)
+                                                ProveedorNativo4 = ProveedoresNativos.Substring(15, 5)
                                             End If
                                         End If
                                     End If
@@ -469,22 +466,22 @@ Partial Public Class Migrador
                                 strSQL = ProductosProveedores_I(CodProv1, CodigoProducto, matProductos("CODIGOPRO").ToString, 0, Nothing, CostoLista, CostoDescuento1, CostoDescuento2, CostoDescuento3, CostoDescuento4, CostoDescuento5, 0)
                                 Execute(strSQL, CommandType.Text)
 
-                                If ProsiguePrv2 <> "" Then
-                                    CodProv2 = GetIdProveedor(ProsiguePrv2)
+                                If ProveedorNativo2 <> "" Then
+                                    CodProv2 = GetIdProveedor(ProveedorNativo2)
                                     If CodProv2 <> 0 Then
                                         strSQL = ProductosProveedores_I(CodProv2, CodigoProducto, matProductos("CODIGOPRO").ToString, 0, Nothing, 0, 0, 0, 0, 0, 0, 0)
                                         Execute(strSQL, CommandType.Text)
                                     End If
                                 End If
-                                If ProsiguePrv3 <> "" Then
-                                    CodProv3 = GetIdProveedor(ProsiguePrv3)
+                                If ProveedorNativo3 <> "" Then
+                                    CodProv3 = GetIdProveedor(ProveedorNativo3)
                                     If CodProv3 <> 0 Then
                                         strSQL = ProductosProveedores_I(CodProv3, CodigoProducto, matProductos("CODIGOPRO").ToString, 0, Nothing, 0, 0, 0, 0, 0, 0, 0)
                                         Execute(strSQL, CommandType.Text)
                                     End If
                                 End If
-                                If ProsiguePrv4 <> "" Then
-                                    Dim CodProv4 As Long = GetIdProveedor(ProsiguePrv4)
+                                If ProveedorNativo4 <> "" Then
+                                    Dim CodProv4 As Long = GetIdProveedor(ProveedorNativo4)
                                     If CodProv4 <> 0 Then
                                         strSQL = ProductosProveedores_I(CodProv4, CodigoProducto, matProductos("CODIGOPRO").ToString, 0, Nothing, 0, 0, 0, 0, 0, 0, 0)
                                         Execute(strSQL, CommandType.Text)
@@ -496,8 +493,8 @@ Partial Public Class Migrador
                                 Execute(strSQL, CommandType.Text)
                                 strSQL = ProductosProveedores_I(CodProv1, CodigoProducto, matProductos("CODIGOPRO").ToString, 0, fechaStock, CostoLista, CostoDescuento1, CostoDescuento2, CostoDescuento3, CostoDescuento4, CostoDescuento5, 0)
                                 Execute(strSQL, CommandType.Text)
-                                If ProsiguePrv2 <> "" Then
-                                    CodProv2 = GetIdProveedor(ProsiguePrv2)
+                                If ProveedorNativo2 <> "" Then
+                                    CodProv2 = GetIdProveedor(ProveedorNativo2)
                                     If CodProv2 <> 0 Then
                                         strSQL = ProductosProveedores_D(CodProv2, CodigoProducto)
                                         Execute(strSQL, CommandType.Text)
@@ -505,8 +502,8 @@ Partial Public Class Migrador
                                         Execute(strSQL, CommandType.Text)
                                     End If
                                 End If
-                                If ProsiguePrv3 <> "" Then
-                                    CodProv3 = GetIdProveedor(ProsiguePrv3)
+                                If ProveedorNativo3 <> "" Then
+                                    CodProv3 = GetIdProveedor(ProveedorNativo3)
                                     If CodProv3 <> 0 Then
                                         strSQL = ProductosProveedores_D(CodProv3, CodigoProducto)
                                         Execute(strSQL, CommandType.Text)
@@ -514,8 +511,8 @@ Partial Public Class Migrador
                                         Execute(strSQL, CommandType.Text)
                                     End If
                                 End If
-                                If ProsiguePrv4 <> "" Then
-                                    Dim CodProv4 As Long = GetIdProveedor(ProsiguePrv4)
+                                If ProveedorNativo4 <> "" Then
+                                    Dim CodProv4 As Long = GetIdProveedor(ProveedorNativo4)
                                     If CodProv4 <> 0 Then
                                         strSQL = ProductosProveedores_D(CodProv4, CodigoProducto)
                                         Execute(strSQL, CommandType.Text)
@@ -534,7 +531,7 @@ Partial Public Class Migrador
                 objReporteExcepciones.WriteLine(ex.Message)
                 objReporteExcepciones.Close()
                 If Not ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
-                    CantidadMigrados += 1
+                    CantidadNoMigrados += 1
                     If MessageBox.Show(ex.Message & vbCr & _
                         "---------------------------------" & vbCr & strSQL & " sigue?", Me.Text, _
                         MessageBoxButtons.YesNo) = DialogResult.No Then Exit For
@@ -544,8 +541,8 @@ Partial Public Class Migrador
         Next
 
         objDialogo = DialogResult.Yes
-        If CantidadMigrados > 0 Then
-            objDialogo = MessageBox.Show("No se migraron " & CantidadMigrados.ToString & " Productos. Confirma la actualizacion ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        If CantidadNoMigrados > 0 Then
+            objDialogo = MessageBox.Show("No se migraron " & CantidadNoMigrados.ToString & " Productos. Confirma la actualizacion ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         End If
         If objDialogo = DialogResult.Yes Then
             ' hace commit
