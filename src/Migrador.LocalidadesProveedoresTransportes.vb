@@ -20,11 +20,10 @@ Partial Public Class Migrador
 
         Dim ContErrores As Integer = 0
         Dim ContRegistros As Integer = 0
-        Dim ContReg As Integer = 0
+        Dim ContMigrados As Integer = 0
 
         Dim SQL As String = ""
         Dim myReader As SqlDataReader
-        Dim s As String = ""
         Dim myCommand2 As SqlCommand
         Dim Existe As Boolean
 
@@ -88,15 +87,15 @@ Partial Public Class Migrador
                 End If
 
                 Execute(SQL, CommandType.Text)
-                If Not Existe Then ContReg += 1
+                If Not Existe Then ContMigrados += 1
 
             Catch Ex As Exception
 
-                Dim Texto1 As StreamWriter
-                Texto1 = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
-                Texto1.WriteLine(SQL)
-                Texto1.WriteLine(Ex.Message)
-                Texto1.Close()
+                Dim objWriter As StreamWriter
+                objWriter = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
+                objWriter.WriteLine(SQL)
+                objWriter.WriteLine(Ex.Message)
+                objWriter.Close()
 
                 If Not Ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
                     ContErrores += 1
@@ -115,7 +114,7 @@ Partial Public Class Migrador
         If resp = DialogResult.Yes Then
             myTransaction.Commit()
 
-            MessageBox.Show(String.Concat(ContReg.ToString, " Localidades fueron migradas con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(String.Concat(ContMigrados.ToString, " Localidades fueron migradas con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
 
             pgb.Value = 0
         Else
@@ -137,11 +136,10 @@ Partial Public Class Migrador
 
         Dim ContErrores As Integer = 0
         Dim ContRegistros As Integer = 0
-        Dim ContReg As Integer = 0
+        Dim ContMigrados As Integer = 0
 
         Dim SQL As String = ""
         Dim myReader As SqlDataReader
-        Dim s As String = ""
         Dim myCommand2 As SqlCommand
         Dim Existe As Boolean
 
@@ -272,15 +270,15 @@ Partial Public Class Migrador
                 End If
 
                 Execute(SQL, CommandType.Text)
-                ContReg += 1
+                ContMigrados += 1
 
             Catch Ex As Exception
 
-                Dim Texto1 As StreamWriter
-                Texto1 = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
-                Texto1.WriteLine(SQL)
-                Texto1.WriteLine(Ex.Message)
-                Texto1.Close()
+                Dim objWriter As StreamWriter
+                objWriter = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
+                objWriter.WriteLine(SQL)
+                objWriter.WriteLine(Ex.Message)
+                objWriter.Close()
 
                 If Not Ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
                     ContErrores += 1
@@ -297,8 +295,7 @@ Partial Public Class Migrador
         If resp = DialogResult.Yes Then
             myTransaction.Commit()
 
-            Dim tot As Integer = ContReg
-            MessageBox.Show(String.Concat(tot.ToString, " Proveedores fueron migrados con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(String.Concat(ContMigrados.ToString, " Proveedores fueron migrados con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
 
             pgb.Value = 0
         Else
@@ -320,11 +317,10 @@ Partial Public Class Migrador
 
         Dim ContErrores As Integer = 0
         Dim ContRegistros As Integer = 0
-        Dim ContReg As Integer = 0
+        Dim ContMigrados As Integer = 0
 
         Dim SQL As String = ""
         Dim myReader As SqlDataReader
-        Dim s As String = ""
         Dim myCommand2 As SqlCommand
         Dim Existe As Boolean
 
@@ -394,15 +390,15 @@ Partial Public Class Migrador
                     SQL = Module1.Transportistas_U(IdTransportista, dr("NOMBRE").ToString, dr("DIRECCION").ToString, Integer.Parse(dr("CODPOS").ToString), dr("CUITRANSPO").ToString.Trim.Replace("-", ""), dr("TELEFONO").ToString, IdCondicionIva, "")
                 End If
                 Execute(SQL, CommandType.Text)
-                ContReg += 1
+                ContMigrados += 1
 
             Catch Ex As Exception
 
-                Dim Texto1 As StreamWriter
-                Texto1 = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
-                Texto1.WriteLine(SQL)
-                Texto1.WriteLine(Ex.Message)
-                Texto1.Close()
+                Dim objWriter As StreamWriter
+                objWriter = My.Computer.FileSystem.OpenTextFileWriter("Migrador_Log.txt", True)
+                objWriter.WriteLine(SQL)
+                objWriter.WriteLine(Ex.Message)
+                objWriter.Close()
 
                 If Not Ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
                     ContErrores += 1
@@ -421,7 +417,7 @@ Partial Public Class Migrador
         If resp = DialogResult.Yes Then
             myTransaction.Commit()
 
-            MessageBox.Show(String.Concat(ContReg.ToString, " Transportes fueron migrados con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            MessageBox.Show(String.Concat(ContMigrados.ToString, " Transportes fueron migrados con exito!!!!"), Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
             pgb.Value = 0
         Else
             Throw New Exception("No se grabaron los registros")
