@@ -32,16 +32,14 @@ Partial Public Class Migrador
         mContador = 0
         ContadorRegistrosMigrado = 0
         Dim mSql As String
-        Dim mContador1 As Long
+        Dim mIdCliente As Long
         Dim mTipoIva As Integer
         Dim mCodPos As Integer
-        Dim Contador As Integer
         Dim reader As SqlDataReader
 
         mSql = ""
-        mContador1 = 1
+        mIdCliente = 1
         mTipoIva = 0
-        Contador = 0
         mCodPos = 0
         mCuit = ""
 
@@ -179,18 +177,18 @@ Partial Public Class Migrador
                     End If
                 End If
 
-                ' mContador1 starts at 1 and is incremented before use, so the first migrated
+                ' mIdCliente starts at 1 and is incremented before use, so the first migrated
                 ' client gets IdCliente 2. Ids follow the position of non-skipped rows, not
                 ' CODIGO. Rerunning with the same row order finds the existing ids and updates
                 ' them.
-                mContador1 += 1
+                mIdCliente += 1
                 '==================================
                 'Preparación 0010 - Cliente
                 '==================================
 
                 mSql = "SELECT COUNT(*) as registros from Clientes "
                 ' This existence check decides between Clientes_U and Clientes_I further down.
-                mSql &= " WHERE IdCliente = " & mContador1.ToString
+                mSql &= " WHERE IdCliente = " & mIdCliente.ToString
                 mCommand = New SqlCommand(mSql, myConnection, myTransaction)
                 reader = mCommand.ExecuteReader()
                 reader.Read()
@@ -287,9 +285,9 @@ Partial Public Class Migrador
                     ' Apostrophes become ´ so that a name cannot end a string literal in the
                     ' generated SQL text. Each value is trimmed and cut to 100 characters, and the
                     ' email to 50.
-                    mSql = Clientes_U(mContador1, mContador1, Strings.Left(nombre.Trim.Replace("'", "´"), 100), Strings.Left(nombrefant.Trim.Replace("'", "´"), 100), Strings.Left(direccion.Trim.Replace("'", "´"), 100), mCodPos, Strings.Left(telefono.Trim.Replace("'", "´"), 100), Date.Today, 0, Strings.Left(email.Trim.Replace("'", "´"), 50), Strings.Left(celular.Trim.Replace("'", "´"), 100), "", "", "", "", mCodPos, Date.Today, Date.Today, 0.0, 0, 1, CShort(mTipoIva), mCuit, "COD", "1", "", 0, "General", 0.0, 0, 0, 0, True, "", 0, 0, "", False, False, False, 0, 0, 0.0, 0.0, 0, 0, "", "", TipoDoc, NroDoc)
+                    mSql = Clientes_U(mIdCliente, mIdCliente, Strings.Left(nombre.Trim.Replace("'", "´"), 100), Strings.Left(nombrefant.Trim.Replace("'", "´"), 100), Strings.Left(direccion.Trim.Replace("'", "´"), 100), mCodPos, Strings.Left(telefono.Trim.Replace("'", "´"), 100), Date.Today, 0, Strings.Left(email.Trim.Replace("'", "´"), 50), Strings.Left(celular.Trim.Replace("'", "´"), 100), "", "", "", "", mCodPos, Date.Today, Date.Today, 0.0, 0, 1, CShort(mTipoIva), mCuit, "COD", "1", "", 0, "General", 0.0, 0, 0, 0, True, "", 0, 0, "", False, False, False, 0, 0, 0.0, 0.0, 0, 0, "", "", TipoDoc, NroDoc)
                 Else
-                    mSql = Clientes_I(mContador1, mContador1, Strings.Left(nombre.Trim.Replace("'", "´"), 100), Strings.Left(nombrefant.Trim.Replace("'", "´"), 100), Strings.Left(direccion.Trim.Replace("'", "´"), 100), mCodPos, Strings.Left(telefono.Trim.Replace("'", "´"), 100), Date.Today, 0, Strings.Left(email.Trim.Replace("'", "´"), 50), Strings.Left(celular.Trim.Replace("'", "´"), 100), "", "", "", "", mCodPos, Date.Today, Date.Today, 0.0, 0, 1, CShort(mTipoIva), mCuit, "COD", "1", "", 0, "General", 0.0, 0, 0, 0, True, "", 0, 0, "", False, False, False, 0, 0, 0.0, 0.0, 0, 0, "", "", TipoDoc, NroDoc, 0, "", 0)
+                    mSql = Clientes_I(mIdCliente, mIdCliente, Strings.Left(nombre.Trim.Replace("'", "´"), 100), Strings.Left(nombrefant.Trim.Replace("'", "´"), 100), Strings.Left(direccion.Trim.Replace("'", "´"), 100), mCodPos, Strings.Left(telefono.Trim.Replace("'", "´"), 100), Date.Today, 0, Strings.Left(email.Trim.Replace("'", "´"), 50), Strings.Left(celular.Trim.Replace("'", "´"), 100), "", "", "", "", mCodPos, Date.Today, Date.Today, 0.0, 0, 1, CShort(mTipoIva), mCuit, "COD", "1", "", 0, "General", 0.0, 0, 0, 0, True, "", 0, 0, "", False, False, False, 0, 0, 0.0, 0.0, 0, 0, "", "", TipoDoc, NroDoc, 0, "", 0)
                 End If
                 Execute(mSql, Data.CommandType.Text)
                 ContadorRegistrosMigrado += 1
