@@ -1,4 +1,5 @@
 Imports System.Data.Common
+' Carga del formulario, sus botones, el acceso a SIGA y la migración de Marcas y Rubros.
 
 Partial Public Class Migrador
     Inherits System.Windows.Forms.Form
@@ -209,11 +210,7 @@ Partial Public Class Migrador
             If myConnection.State <> ConnectionState.Open Then
                 Call myConnection.Open()
             End If
-            Dim ad As DbDataAdapter
-            ad = myProvider.CreateDataAdapter
             myCommand = myProvider.CreateCommand
-            Dim ds As DataSet
-            ds = New DataSet
             myCommand.Connection = myConnection
             If myTransaction IsNot Nothing Then
                 myCommand.Transaction = myTransaction
@@ -225,9 +222,7 @@ Partial Public Class Migrador
                 tipo.Value = par.Value
                 LoadParameter(par.Key, ParameterDirection.Input, tipo.DbType, par.Value)
             Next
-            Dim err As String
-            Dim cant = myCommand.ExecuteNonQuery()
-            err = ""
+            myCommand.ExecuteNonQuery()
         Catch ex As Exception
             Throw ex
         Finally
@@ -282,10 +277,10 @@ Partial Public Class Migrador
         myCommand.Transaction = myTransaction
         myCommand.CommandType = CommandType.Text
 
-        Dim grabar As Boolean
+        Dim existe As Boolean
         Dim cmdNet As SqlClient.SqlCommand
         Dim reader As SqlClient.SqlDataReader
-        Dim count As Integer = 0
+        Dim noMigradas As Integer = 0
         Dim counter As Integer = 0
         Dim migradas As Integer = 0
         Dim r As DialogResult
@@ -298,35 +293,35 @@ Partial Public Class Migrador
         pgb.Minimum = 0
         pgb.Value = 0
 
-        For Each rows As DataRow In Me.DSMigrador.Tables("Marcas").Rows
+        For Each row As DataRow In Me.DSMigrador.Tables("Marcas").Rows
             Application.DoEvents()
             Try
                 counter += 1
                 pgb.Value = counter
                 'Se saltea las marcas sin código
-                If String.IsNullOrEmpty(rows("NUMERO").ToString.Trim) Then
+                If String.IsNullOrEmpty(row("NUMERO").ToString.Trim) Then
                     Continue For
                 End If
 
-                _key = Microsoft.VisualBasic.Left(rows("NUMERO").ToString.Trim, 15)
+                _key = Microsoft.VisualBasic.Left(row("NUMERO").ToString.Trim, 15)
                 _sql = "SELECT COUNT(*) as registros from Marcas "
                 _sql &= " WHERE IdMarca = " & _key.ToString
 
                 cmdNet = New SqlClient.SqlCommand(_sql, myConnection, myTransaction)
                 reader = cmdNet.ExecuteReader
                 reader.Read()
-                grabar = reader.GetValue(0) = 1
+                existe = reader.GetValue(0) = 1
                 reader.Close()
                 reader = Nothing
                 cmdNet = Nothing
 
-                If IsNumeric(Microsoft.VisualBasic.Left(rows("DESCRIP").Trim.Replace("'", "´"), 3)) Then
-                    _desc = Microsoft.VisualBasic.Left(rows("DESCRIP").Trim.Replace("'", "´").ToString.Substring(3).Trim, 60)
+                If IsNumeric(Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´"), 3)) Then
+                    _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´").ToString.Substring(3).Trim, 60)
                 Else
-                    _desc = Microsoft.VisualBasic.Left(rows("DESCRIP").Trim.Replace("'", "´"), 60).Trim
+                    _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´"), 60).Trim
                 End If
 
-                If Not grabar Then
+                If Not existe Then
                     _sql = Marcas_I(_key, _desc, 0)
                 Else
                     _sql = Marcas_U(_key, _desc, 0)
@@ -340,7 +335,7 @@ Partial Public Class Migrador
                 objWriter.WriteLine(ex.Message)
                 objWriter.Close()
                 If Not ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
-                    count = count + 1
+                    noMigradas = noMigradas + 1
                     r = MessageBox.Show(ex.Message & vbCr &
                                        "---------------------------------" & vbCr &
                                        _sql & " sigue?", Me.Text,
@@ -354,8 +349,8 @@ Partial Public Class Migrador
         Next
 
         r = DialogResult.Yes
-        If count > 0 Then
-            r = MessageBox.Show("No se migraron " & count.ToString & " Marcas. Confirma la actualizacion ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        If noMigradas > 0 Then
+            r = MessageBox.Show("No se migraron " & noMigradas.ToString & " Marcas. Confirma la actualizacion ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         End If
         If r = DialogResult.Yes Then
             myTransaction.Commit()
@@ -375,7 +370,7 @@ Partial Public Class Migrador
         myCommand.Transaction = myTransaction
         myCommand.CommandType = CommandType.Text
 
-        Dim count As Integer = 0
+        Dim noMigrados As Integer = 0
         Dim counter As Integer = 0
         Dim migrados As Integer = 0
         Dim r As DialogResult
@@ -389,24 +384,24 @@ Partial Public Class Migrador
         pgb.Minimum = 0
         pgb.Value = 0
 
-        For Each rows As DataRow In Me.DSMigrador.Tables("Rubros").Rows
+        For Each row As DataRow In Me.DSMigrador.Tables("Rubros").Rows
             Application.DoEvents()
             Try
                 counter += 1
                 pgb.Value = counter
                 'Se saltean los rubros sin número
-                If String.IsNullOrEmpty(rows("NUMERO").ToString.Trim) Then
+                If String.IsNullOrEmpty(row("NUMERO").ToString.Trim) Then
                     Continue For
                 End If
 
                 'NUMERO es rubro.subrubro (12.05): el subrubro es NUMERO * 100 y el rubro su parte entera
-                _key = Convert.ToInt32(CDec(rows("NUMERO")) * 100)
+                _key = Convert.ToInt32(CDec(row("NUMERO")) * 100)
                 _rubro = _key \ 100
 
-                If IsNumeric(Microsoft.VisualBasic.Left(rows("DESCRIP").Trim.Replace("'", "´"), 3)) Then
-                    _desc = Microsoft.VisualBasic.Left(rows("DESCRIP").Trim.Replace("'", "´").ToString.Substring(3).Trim, 60)
+                If IsNumeric(Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´"), 3)) Then
+                    _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´").ToString.Substring(3).Trim, 60)
                 Else
-                    _desc = Microsoft.VisualBasic.Left(rows("DESCRIP").Trim.Replace("'", "´"), 60).Trim
+                    _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´"), 60).Trim
                 End If
 
                 'Un NUMERO entero (12.00) es también el rubro
@@ -433,7 +428,7 @@ Partial Public Class Migrador
                 objWriter.WriteLine(ex.Message)
                 objWriter.Close()
                 If Not ex.Message.Contains("Infracción de la restricción PRIMARY KEY") Then
-                    count = count + 1
+                    noMigrados = noMigrados + 1
                     r = MessageBox.Show(ex.Message & vbCr &
                                        "---------------------------------" & vbCr &
                                        _sql & " sigue?", Me.Text,
@@ -447,8 +442,8 @@ Partial Public Class Migrador
         Next
 
         r = DialogResult.Yes
-        If count > 0 Then
-            r = MessageBox.Show("No se migraron " & count.ToString & " Rubros. Confirma la actualizacion ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        If noMigrados > 0 Then
+            r = MessageBox.Show("No se migraron " & noMigrados.ToString & " Rubros. Confirma la actualizacion ?", Me.Text, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
         End If
         If r = DialogResult.Yes Then
             myTransaction.Commit()
