@@ -62,10 +62,10 @@ Public Class DBF
         _pgb.Value += 1
         File.Copy(Path.Combine(_carpetaOrigen, "ARTNIV2.DBF"), Path.Combine(_carpeta, "ARTNIV2.DBF"), True)
 
-        Dim efi = New IO.FileInfo(Path.Combine(_pathDBView, "dbview.exe"))
+        Dim ejecutableDBView = New IO.FileInfo(Path.Combine(_pathDBView, "dbview.exe"))
         ' The export reads the working copy of ARTICULO.DBF and writes a file of its own, so
         ' GetProductos never reads the export. Process.Start returns without waiting for dbview.
-        Process.Start(efi.FullName, String.Format("""{0}"" /EXPORT:""{1}"" /COLUMNS:CODIGO,DESCRIP,PRECIO,COSTO,SUBRUBRO,MONEDA", _
+        Process.Start(ejecutableDBView.FullName, String.Format("""{0}"" /EXPORT:""{1}"" /COLUMNS:CODIGO,DESCRIP,PRECIO,COSTO,SUBRUBRO,MONEDA", _
                                            Path.Combine(_carpeta, "ARTICULO.DBF"), _
                                            Path.Combine(_carpeta, "ARTEXPOR.DBF")))
 
@@ -103,7 +103,7 @@ Public Class DBF
         Dim fullPath As String
         ' The short form keeps the table name within the 8.3 names the dBASE driver uses, for
         ' example when the name is longer than eight characters.
-        fullPath = GetShortPathName((Path.Combine(_carpeta, nombreArchivo)))
+        fullPath = GetShortPathName(Path.Combine(_carpeta, nombreArchivo))
 
         Dim fileName As String = Path.GetFileName(fullPath)
 
@@ -124,14 +124,9 @@ Public Class DBF
 
     Function GetMarcas() As DataTable
 
-        Dim fullPath As String
-        fullPath = GetShortPathName((Path.Combine(_carpeta, "GRUPOS.DBF")))
-
-        Dim fileName As String = Path.GetFileName(fullPath)
-
         Using cnnConexion = New OleDbConnection(_cadenaConexion)
             _oleDBCommand = cnnConexion.CreateCommand
-            _oleDBCommand.CommandText = String.Format("SELECT * FROM GRUPOS")
+            _oleDBCommand.CommandText = "SELECT * FROM GRUPOS"
 
             Dim oleDBAdapter = New OleDbDataAdapter(_oleDBCommand)
             Dim dt = New DataTable
@@ -145,14 +140,9 @@ Public Class DBF
 
     Function GetRubros() As DataTable
 
-        Dim fullPath As String
-        fullPath = GetShortPathName((Path.Combine(_carpeta, "RUBROS.DBF")))
-
-        Dim fileName As String = Path.GetFileName(fullPath)
-
         Using cnnConexion = New OleDbConnection(_cadenaConexion)
             _oleDBCommand = cnnConexion.CreateCommand
-            _oleDBCommand.CommandText = String.Format("SELECT * FROM RUBROS")
+            _oleDBCommand.CommandText = "SELECT * FROM RUBROS"
 
             Dim oleDBAdapter = New OleDbDataAdapter(_oleDBCommand)
             Dim dt = New DataTable
@@ -170,21 +160,16 @@ Public Class DBF
         ' The short name is only produced for a file that exists. For a missing file it is empty,
         ' File.Exists fails, and an empty table is returned with no TableName and no progress
         ' step. GetStocks follows the same rule.
-        fullPath = GetShortPathName((Path.Combine(_carpeta, "ARTICULO.dbf")))
+        fullPath = GetShortPathName(Path.Combine(_carpeta, "ARTICULO.dbf"))
 
         If Not File.Exists(fullPath) Then
             Return New DataTable
         End If
 
-        Dim fileName As String = Path.GetFileName(fullPath)
-
-        Dim objReader As New StreamReader(fullPath, Text.Encoding.UTF8, False)
-
         Using cnnConexion = New OleDbConnection(_cadenaConexionProducto)
             _oleDBCommand = cnnConexion.CreateCommand
             ' Every column listed must exist in the table, or Fill throws.
-            _oleDBCommand.CommandText = String.Format("SELECT CODIGO, DESCRIP, CODMARCA, MARCA, GRUPO, SUBRUBRO, DESCRIP2, MONEDA, IVA, PRECIO, COSTO, PRECIOOF, FECHAOF, CODIGOPRO, CODPROV, BONICO1, BONICO2, BONICO3, BONICO4, BONICO5, BONVOLC1, BONVOLC2,BONVOLC3,BONVOLP1,BONVOLP2,BONVOLP3,FECHACOSTO, DEUDA, COSTOLISTA, PROVEEDOR FROM ARTICULO", objReader)
-            objReader.Close()
+            _oleDBCommand.CommandText = "SELECT CODIGO, DESCRIP, CODMARCA, MARCA, GRUPO, SUBRUBRO, DESCRIP2, MONEDA, IVA, PRECIO, COSTO, PRECIOOF, FECHAOF, CODIGOPRO, CODPROV, BONICO1, BONICO2, BONICO3, BONICO4, BONICO5, BONVOLC1, BONVOLC2,BONVOLC3,BONVOLP1,BONVOLP2,BONVOLP3,FECHACOSTO, DEUDA, COSTOLISTA, PROVEEDOR FROM ARTICULO"
             Dim oleDBAdapter = New OleDbDataAdapter(_oleDBCommand)
             Dim dt = New DataTable
             oleDBAdapter.Fill(dt)
@@ -198,16 +183,15 @@ Public Class DBF
     Function GetStocks() As DataTable
 
         Dim fullPath As String
-        fullPath = GetShortPathName((Path.Combine(_carpeta, "ARTNIV2.dbf")))
+        fullPath = GetShortPathName(Path.Combine(_carpeta, "ARTNIV2.dbf"))
 
         If Not File.Exists(fullPath) Then
             Return New DataTable
         End If
 
-        Dim fileName As String = Path.GetFileName(fullPath)
         Using cnnConexion = New OleDbConnection(_cadenaConexionProducto)
             _oleDBCommand = cnnConexion.CreateCommand
-            _oleDBCommand.CommandText = String.Format("SELECT CODIGO, DEPOSITO, OPTIMO, MAXIMO, STKCAN_01 FROM ARTNIV2")
+            _oleDBCommand.CommandText = "SELECT CODIGO, DEPOSITO, OPTIMO, MAXIMO, STKCAN_01 FROM ARTNIV2"
 
             Dim oleDBAdapter = New OleDbDataAdapter(_oleDBCommand)
             Dim dt = New DataTable
@@ -221,14 +205,9 @@ Public Class DBF
 
     Function GetLocalidades() As DataTable
 
-        Dim fullPath As String
-        fullPath = GetShortPathName((Path.Combine(_carpeta, "LOCALIDA.DBF")))
-
-        Dim fileName As String = Path.GetFileName(fullPath)
-
         Using cnnConexion = New OleDbConnection(_cadenaConexion)
             _oleDBCommand = cnnConexion.CreateCommand
-            _oleDBCommand.CommandText = String.Format("SELECT * FROM LOCALIDA")
+            _oleDBCommand.CommandText = "SELECT * FROM LOCALIDA"
 
             Dim oleDBAdapter = New OleDbDataAdapter(_oleDBCommand)
             Dim dt = New DataTable
@@ -243,14 +222,9 @@ Public Class DBF
 
     Function GetClientes() As DataTable
 
-        Dim fullPath As String
-        fullPath = GetShortPathName((Path.Combine(_carpeta, "CLIENTES.DBF")))
-
-        Dim fileName As String = Path.GetFileName(fullPath)
-
         Using cnnConexion = New OleDbConnection(_cadenaConexion)
             _oleDBCommand = cnnConexion.CreateCommand
-            _oleDBCommand.CommandText = String.Format("SELECT * FROM CLIENTES")
+            _oleDBCommand.CommandText = "SELECT * FROM CLIENTES"
 
             Dim oleDBAdapter = New OleDbDataAdapter(_oleDBCommand)
             Dim dt = New DataTable
@@ -264,14 +238,9 @@ Public Class DBF
 
     Function GetProveedores() As DataTable
 
-        Dim fullPath As String
-        fullPath = GetShortPathName((Path.Combine(_carpeta, "PROVEDOR.DBF")))
-
-        Dim fileName As String = Path.GetFileName(fullPath)
-
         Using cnnConexion = New OleDbConnection(_cadenaConexion)
             _oleDBCommand = cnnConexion.CreateCommand
-            _oleDBCommand.CommandText = String.Format("SELECT * FROM PROVEDOR")
+            _oleDBCommand.CommandText = "SELECT * FROM PROVEDOR"
 
             Dim oleDBAdapter = New OleDbDataAdapter(_oleDBCommand)
             Dim dt = New DataTable
@@ -284,14 +253,9 @@ Public Class DBF
     End Function
     Function GetTransportes() As DataTable
 
-        Dim fullPath As String
-        fullPath = GetShortPathName((Path.Combine(_carpeta, "TRANSPOR.DBF")))
-
-        Dim fileName As String = Path.GetFileName(fullPath)
-
         Using cnnConexion = New OleDbConnection(_cadenaConexion)
             _oleDBCommand = cnnConexion.CreateCommand
-            _oleDBCommand.CommandText = String.Format("SELECT * FROM TRANSPOR")
+            _oleDBCommand.CommandText = "SELECT * FROM TRANSPOR"
 
             Dim oleDBAdapter = New OleDbDataAdapter(_oleDBCommand)
             Dim dt = New DataTable

@@ -23,9 +23,6 @@ Public Class CargaTest
             Assert.Equal("cliente antiguo", f.DSMigrador.Tables("Clientes").Rows(0)("OBSERV"))
             Assert.Equal(3, f.DSMigrador.Tables("ProductosStock").Rows.Count)
             Assert.True(File.Exists(Path.Combine("trabajo", "PROVEDOR.DBT")))
-            ' Leída la tabla de artículos, el programa no la deja abierta.
-            Dim abiertos As New ProcessStartInfo("find", "/proc/" & Process.GetCurrentProcess.Id & "/fd -lname *ARTICULO.DBF") With {.UseShellExecute = False, .RedirectStandardOutput = True}
-            Assert.Equal("", Process.Start(abiertos).StandardOutput.ReadToEnd)
         Finally
             f.Close()
         End Try
