@@ -161,56 +161,56 @@ Friend Class Sesion
 
 #Region "Escritura de tokens"
 
-    Private Sub B(ByVal ParamArray bytes() As Byte)
+    Private Sub Escribir(ByVal ParamArray bytes() As Byte)
         _salida.Write(bytes, 0, bytes.Length)
     End Sub
 
     Private Sub U16(ByVal v As Integer)
-        B(BitConverter.GetBytes(CUShort(v)))
+        Escribir(BitConverter.GetBytes(CUShort(v)))
     End Sub
 
     Private Sub I32(ByVal v As Integer)
-        B(BitConverter.GetBytes(v))
+        Escribir(BitConverter.GetBytes(v))
     End Sub
 
     Private Sub I64(ByVal v As Long)
-        B(BitConverter.GetBytes(v))
+        Escribir(BitConverter.GetBytes(v))
     End Sub
 
     Private Sub BVarchar(ByVal s As String)
-        B(CByte(s.Length))
-        B(Encoding.Unicode.GetBytes(s))
+        Escribir(CByte(s.Length))
+        Escribir(Encoding.Unicode.GetBytes(s))
     End Sub
 
     Private Sub UsVarchar(ByVal s As String)
         U16(s.Length)
-        B(Encoding.Unicode.GetBytes(s))
+        Escribir(Encoding.Unicode.GetBytes(s))
     End Sub
 
     Private Sub Hecho(ByVal token As Byte, ByVal estado As Integer, ByVal comando As Integer, ByVal filas As Long)
-        B(token)
+        Escribir(token)
         U16(estado)
         U16(comando)
         I64(filas)
     End Sub
 
     Private Sub CambioEntorno(ByVal tipo As Byte, ByVal nuevo() As Byte, ByVal viejo() As Byte)
-        B(&HE3)
+        Escribir(&HE3)
         U16(3 + nuevo.Length + viejo.Length)
         ' El nombre de la base (tipo 1) va en caracteres; los demás valores, en bytes.
         Dim unidad As Integer = If(tipo = 1, 2, 1)
-        B(tipo, CByte(nuevo.Length \ unidad))
-        B(nuevo)
-        B(CByte(viejo.Length \ unidad))
-        B(viejo)
+        Escribir(tipo, CByte(nuevo.Length \ unidad))
+        Escribir(nuevo)
+        Escribir(CByte(viejo.Length \ unidad))
+        Escribir(viejo)
     End Sub
 
     Private Sub Errores(ByVal numero As Integer, ByVal texto As String)
         Dim servidor As String = "SQLEXPRESS"
-        B(&HAA)
+        Escribir(&HAA)
         U16(4 + 1 + 1 + 2 + texto.Length * 2 + 1 + servidor.Length * 2 + 1 + 4)
         I32(numero)
-        B(1, CByte(If(numero = 2627, 14, 16)))
+        Escribir(1, CByte(If(numero = 2627, 14, 16)))
         UsVarchar(texto)
         BVarchar(servidor)
         BVarchar("")
@@ -224,44 +224,44 @@ Friend Class Sesion
         Dim opciones = {(0, New Byte() {15, 0, 7, &HD0, 0, 0}), (1, New Byte() {2}), (2, New Byte() {0}), (3, New Byte() {0, 0, 0, 0}), (4, New Byte() {0})}
         Dim desplazamiento As Integer = opciones.Length * 5 + 1
         For Each o In opciones
-            B(CByte(o.Item1), CByte(desplazamiento >> 8), CByte(desplazamiento And 255), 0, CByte(o.Item2.Length))
+            Escribir(CByte(o.Item1), CByte(desplazamiento >> 8), CByte(desplazamiento And 255), 0, CByte(o.Item2.Length))
             desplazamiento += o.Item2.Length
         Next
-        B(&HFF)
+        Escribir(&HFF)
         For Each o In opciones
-            B(o.Item2)
+            Escribir(o.Item2)
         Next
     End Sub
 
-    Private Sub Login(ByVal m() As Byte)
-        Dim catalogo As String = Encoding.Unicode.GetString(m, BitConverter.ToUInt16(m, 68), BitConverter.ToUInt16(m, 70) * 2)
+    Private Sub Login(ByVal mensaje() As Byte)
+        Dim catalogo As String = Encoding.Unicode.GetString(mensaje, BitConverter.ToUInt16(mensaje, 68), BitConverter.ToUInt16(mensaje, 70) * 2)
         _base = AbrirCatalogo(catalogo)
-        CambioEntorno(1, BVar(catalogo), BVar("master"))
+        CambioEntorno(1, EnUnicode(catalogo), EnUnicode("master"))
         CambioEntorno(7, _colacion, New Byte() {})
         Dim programa As String = "Microsoft SQL Server"
-        B(&HAD)
+        Escribir(&HAD)
         U16(1 + 4 + 1 + programa.Length * 2 + 4)
-        B(1, &H74, 0, 0, 4)
+        Escribir(1, &H74, 0, 0, 4)
         BVarchar(programa)
-        B(15, 0, 7, &HD0)
+        Escribir(15, 0, 7, &HD0)
         Hecho(&HFD, 0, 0, 0)
     End Sub
 
-    Private Shared Function BVar(ByVal s As String) As Byte()
+    Private Shared Function EnUnicode(ByVal s As String) As Byte()
         Return Encoding.Unicode.GetBytes(s)
     End Function
 
-    Private Shared Function SaltarEncabezados(ByVal m() As Byte) As Integer
-        Return BitConverter.ToInt32(m, 0)
+    Private Shared Function SaltarEncabezados(ByVal mensaje() As Byte) As Integer
+        Return BitConverter.ToInt32(mensaje, 0)
     End Function
 
-    Private Sub Lote(ByVal m() As Byte)
-        Dim desde As Integer = SaltarEncabezados(m)
-        Consultar(Encoding.Unicode.GetString(m, desde, m.Length - desde), New List(Of KeyValuePair(Of String, Object)), &HFD)
+    Private Sub Lote(ByVal mensaje() As Byte)
+        Dim desde As Integer = SaltarEncabezados(mensaje)
+        Consultar(Encoding.Unicode.GetString(mensaje, desde, mensaje.Length - desde), New List(Of KeyValuePair(Of String, Object)), &HFD)
     End Sub
 
-    Private Sub Transaccion(ByVal m() As Byte)
-        Dim pedido As Integer = BitConverter.ToUInt16(m, SaltarEncabezados(m))
+    Private Sub Transaccion(ByVal mensaje() As Byte)
+        Dim pedido As Integer = BitConverter.ToUInt16(mensaje, SaltarEncabezados(mensaje))
         Dim actual() As Byte = BitConverter.GetBytes(_transaccion)
         Select Case pedido
             Case 5
@@ -284,19 +284,19 @@ Friend Class Sesion
     End Sub
 
     ' RPC: solo sp_executesql (id 10 o por nombre): sentencia, declaración y los valores con su nombre.
-    Private Sub Rpc(ByVal m() As Byte)
-        Dim p As New Lector(m, SaltarEncabezados(m))
-        Dim procedimiento As Integer = p.U16()
-        If procedimiento = &HFFFF Then p.U16() Else p.Texto(procedimiento)
-        p.U16()
+    Private Sub Rpc(ByVal mensaje() As Byte)
+        Dim pedido As New Lector(mensaje, SaltarEncabezados(mensaje))
+        Dim procedimiento As Integer = pedido.U16()
+        If procedimiento = &HFFFF Then pedido.U16() Else pedido.Texto(procedimiento)
+        pedido.U16()
         Dim valores As New List(Of KeyValuePair(Of String, Object))
-        While p.Pos < m.Length
-            Dim nombre As String = p.Texto(p.U8())
-            p.U8()
-            valores.Add(New KeyValuePair(Of String, Object)(nombre, p.Valor()))
+        While pedido.Pos < mensaje.Length
+            Dim nombre As String = pedido.Texto(pedido.U8())
+            pedido.U8()
+            valores.Add(New KeyValuePair(Of String, Object)(nombre, pedido.Valor()))
         End While
         Consultar(CStr(valores(0).Value), valores.Skip(2).ToList, &HFF)
-        B(&H79)
+        Escribir(&H79)
         I32(0)
         Hecho(&HFE, 0, &HE0, 0)
     End Sub
@@ -346,7 +346,7 @@ Friend Class Sesion
             filas.Add(fila)
         End While
         Dim tipos(lector.FieldCount - 1) As String
-        B(&H81)
+        Escribir(&H81)
         U16(lector.FieldCount)
         For i As Integer = 0 To lector.FieldCount - 1
             Dim declarado As String = lector.GetDataTypeName(i).ToLowerInvariant
@@ -359,22 +359,22 @@ Friend Class Sesion
             I32(0)
             U16(1)
             Select Case tipos(i)
-                Case "bigint" : B(&H26, 8)
-                Case "int" : B(&H26, 4)
-                Case "smallint" : B(&H26, 2)
-                Case "bit" : B(&H68, 1)
-                Case "decimal" : B(&H6A, 17, 38, 4)
-                Case "float" : B(&H6D, 8)
-                Case "datetime" : B(&H6F, 8)
+                Case "bigint" : Escribir(&H26, 8)
+                Case "int" : Escribir(&H26, 4)
+                Case "smallint" : Escribir(&H26, 2)
+                Case "bit" : Escribir(&H68, 1)
+                Case "decimal" : Escribir(&H6A, 17, 38, 4)
+                Case "float" : Escribir(&H6D, 8)
+                Case "datetime" : Escribir(&H6F, 8)
                 Case Else
-                    B(&HE7)
+                    Escribir(&HE7)
                     U16(8000)
-                    B(_colacion)
+                    Escribir(_colacion)
             End Select
             BVarchar(lector.GetName(i))
         Next
         For Each fila In filas
-            B(&HD1)
+            Escribir(&HD1)
             For i As Integer = 0 To fila.Length - 1
                 EscribirValor(tipos(i), fila(i))
             Next
@@ -384,30 +384,30 @@ Friend Class Sesion
 
     Private Sub EscribirValor(ByVal tipo As String, ByVal v As Object)
         If v Is DBNull.Value OrElse v Is Nothing Then
-            If tipo = "nvarchar" Then U16(&HFFFF) Else B(0)
+            If tipo = "nvarchar" Then U16(&HFFFF) Else Escribir(0)
             Return
         End If
         Select Case tipo
-            Case "bigint" : B(8) : I64(Convert.ToInt64(v))
-            Case "int" : B(4) : I32(CInt(Convert.ToInt64(v)))
-            Case "smallint" : B(2) : B(BitConverter.GetBytes(CShort(Convert.ToInt64(v))))
-            Case "bit" : B(1, CByte(If(Convert.ToBoolean(v), 1, 0)))
-            Case "float" : B(8) : B(BitConverter.GetBytes(Convert.ToDouble(v)))
+            Case "bigint" : Escribir(8) : I64(Convert.ToInt64(v))
+            Case "int" : Escribir(4) : I32(CInt(Convert.ToInt64(v)))
+            Case "smallint" : Escribir(2) : Escribir(BitConverter.GetBytes(CShort(Convert.ToInt64(v))))
+            Case "bit" : Escribir(1, CByte(If(Convert.ToBoolean(v), 1, 0)))
+            Case "float" : Escribir(8) : Escribir(BitConverter.GetBytes(Convert.ToDouble(v)))
             Case "decimal"
                 Dim escalado As Decimal = Decimal.Round(Convert.ToDecimal(v) * 10000D)
                 Dim partes() As Integer = Decimal.GetBits(escalado)
-                B(17, CByte(If(escalado < 0, 0, 1)))
+                Escribir(17, CByte(If(escalado < 0, 0, 1)))
                 I32(partes(0)) : I32(partes(1)) : I32(partes(2)) : I32(0)
             Case "datetime"
                 ' Como SQL Server, una cadena vacía en una columna datetime vale 1900-01-01.
                 Dim fecha As Date = If(TypeOf v Is Date, CDate(v), If(CStr(v).Trim = "", #1/1/1900#, Date.Parse(CStr(v), Globalization.CultureInfo.InvariantCulture)))
-                B(8)
+                Escribir(8)
                 I32((fecha.Date - #1/1/1900#).Days)
                 I32(CInt(Math.Round(fecha.TimeOfDay.TotalMilliseconds * 0.3)))
             Case Else
                 Dim texto() As Byte = Encoding.Unicode.GetBytes(Convert.ToString(v, Globalization.CultureInfo.InvariantCulture))
                 U16(texto.Length)
-                B(texto)
+                Escribir(texto)
         End Select
     End Sub
 
@@ -416,27 +416,27 @@ End Class
 ''' <summary>Lee los valores de un pedido RPC: TYPE_INFO y valor de cada parámetro.</summary>
 Friend Class Lector
 
-    Private ReadOnly _m() As Byte
+    Private ReadOnly _mensaje() As Byte
     Public Pos As Integer
 
-    Public Sub New(ByVal m() As Byte, ByVal desde As Integer)
-        _m = m
+    Public Sub New(ByVal mensaje() As Byte, ByVal desde As Integer)
+        _mensaje = mensaje
         Pos = desde
     End Sub
 
     Public Function U8() As Integer
         Pos += 1
-        Return _m(Pos - 1)
+        Return _mensaje(Pos - 1)
     End Function
 
     Public Function U16() As Integer
         Pos += 2
-        Return BitConverter.ToUInt16(_m, Pos - 2)
+        Return BitConverter.ToUInt16(_mensaje, Pos - 2)
     End Function
 
     Public Function Bytes(ByVal n As Integer) As Byte()
         Pos += n
-        Return _m.Skip(Pos - n).Take(n).ToArray
+        Return _mensaje.Skip(Pos - n).Take(n).ToArray
     End Function
 
     Public Function Texto(ByVal caracteres As Integer) As String
