@@ -274,7 +274,7 @@ Public Class DBF
     Private Function GetShortPathName(ByVal fullName As String) As String
 
         Dim shortPathString As New Text.StringBuilder(260)
-        GetShortPathName(fullName, shortPathString, 260)
+        GetShortPathName(fullName, shortPathString, shortPathString.Capacity)
         Return shortPathString.ToString()
 
     End Function

@@ -229,7 +229,7 @@ Partial Public Class Migrador
                     Else
                         If mCuit.Length <> 11 Then
                             TipoDoc = "DNI"
-                            NroDoc = Long.Parse(mCuit.ToString())
+                            NroDoc = Long.Parse(mCuit)
                             'e1 mCuit =  autonumerar en el SP sN
                             mCuit = ""
                         End If

@@ -316,7 +316,7 @@ Partial Public Class Migrador
                 cmdNet = Nothing
 
                 If IsNumeric(Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´"), 3)) Then
-                    _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´").ToString.Substring(3).Trim, 60)
+                    _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´").Substring(3).Trim, 60)
                 Else
                     _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´"), 60).Trim
                 End If
@@ -399,7 +399,7 @@ Partial Public Class Migrador
                 _rubro = _key \ 100
 
                 If IsNumeric(Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´"), 3)) Then
-                    _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´").ToString.Substring(3).Trim, 60)
+                    _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´").Substring(3).Trim, 60)
                 Else
                     _desc = Microsoft.VisualBasic.Left(row("DESCRIP").Trim.Replace("'", "´"), 60).Trim
                 End If
