@@ -91,8 +91,6 @@ Partial Public Class Migrador
             Application.DoEvents()
             Dim email As String
             Dim celular As String
-            Dim localidad As String
-            Dim TipoIva As Integer
             Dim nombre As String
             Dim nombrefant As String
             Dim direccion As String
